@@ -1,0 +1,9 @@
+''' <summary>
+''' Borderless, topmost dialog whose only button closes it.
+''' </summary>
+Public Class frmCancelDecommission
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Me.Close()
+    End Sub
+End Class
