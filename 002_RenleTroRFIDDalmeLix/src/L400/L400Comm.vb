@@ -737,7 +737,7 @@ Namespace L400
             ' At most 128 bytes. The reply must be as long as the sequence sent. A Nothing
             ' ByteSequence throws NullReferenceException here.
             If ByteSequence.Length > 128 Then Throw New ArgumentOutOfRangeException("ByteSequence", "ByteSequence Max Length = 128d")
-            Cmd = New L400Command(CommandId.SPEED_BENCH, ByteSequence)
+            Cmd = New L400Command(CommandId.LOOP_BACK, ByteSequence)
             Dim Rsp As L400Response = Nothing
             If TxCmdRxRsp(Cmd, Rsp) Then
                 If Rsp.DataLength = ByteSequence.Length Then
@@ -1106,7 +1106,7 @@ Namespace L400
             Dim Cmd As L400Command
 
             TagSetParam = False
-            Cmd = New L400Command(CommandId.TAG_GET_PARAM)
+            Cmd = New L400Command(CommandId.TAG_SET_PARAM)
             Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
             Cmd.AppendData(CType(RFTagType, Byte))
             Cmd.AppendData(ParamId)
@@ -1605,7 +1605,7 @@ Namespace L400
 
             ISO15693ReadMultipleBlocks = False
             If TagUID IsNot Nothing AndAlso TagUID.Length <> 8 Then Throw New ArgumentNullException("TagUID", "TagUID Length Must be 8")
-            Cmd = New L400Command(CommandId.ISO15693_WRITE_MULTIPLE_BLOCKS)
+            Cmd = New L400Command(CommandId.ISO15693_READ_MULTIPLE_BLOCKS)
             Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
             Cmd.AppendData(FirstBlock)
             Cmd.AppendData(NumberOfBlocks)

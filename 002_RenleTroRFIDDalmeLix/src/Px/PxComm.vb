@@ -145,8 +145,8 @@ Namespace Px
                     ' Store the version
                     mReaderInfo.Version = String.Format(
                        "{0}.{1}",
-                       Rsp.Data.Item(0).Item(0),
-                       Rsp.Data.Item(0).Item(1)
+                       Rsp.Data.Item(0)(0),
+                       Rsp.Data.Item(0)(1)
                     )
 
                     ' Extract the type
@@ -255,7 +255,7 @@ Namespace Px
                 If (Not Rsp.Data Is Nothing) AndAlso (Rsp.Data.Count = 1) AndAlso (Rsp.Data.Item(0).Length = 1) Then
 
                     ' Extract the type
-                    RFTagType = CType(Rsp.Data.Item(0).Item(0), TagType)
+                    RFTagType = CType(Rsp.Data.Item(0)(0), TagType)
 
                     ' Response succeed
                     Result = True
@@ -281,7 +281,7 @@ Namespace Px
             ' Send/receive
             If TxCmdRxRsp(Cmd, Rsp) Then
                 If (Not Rsp.Data Is Nothing) AndAlso (Rsp.Data.Count = 1) AndAlso (Rsp.Data.Item(0).Length = 1) Then
-                    State = Rsp.Data.Item(0).Item(0)
+                    State = Rsp.Data.Item(0)(0)
                     Result = True
                 End If
             End If

@@ -1,6 +1,14 @@
 Namespace S004
 Public Module S004Support
 
+    ' Command ids S004Comm sends.
+    Public Const CmdIdReaderInfo As CommandId = CommandId.GetReaderInfo
+    Public Const CmdIdResetReader As CommandId = CommandId.ResetReader
+    Public Const SetRFOn As CommandId = CommandId.RFOn
+    Public Const SetRFOff As CommandId = CommandId.RFOff
+    Public Const DetectChipCmd As CommandId = CommandId.DetectChip
+    Public Const ISOCmdExec As CommandId = CommandId.ISOCmdExec
+
     ''' <summary>
     ''' Builds the display name of a command id. A value with no enum name comes back as its decimal
     ''' number. When the name contains "Get" and the same value is also named with "Set", the result
