@@ -123,7 +123,7 @@ Public Class TagEvent
 
 
     '#### Public Methods ####
-    Public Sub GetTagData(ByVal TagData As Byte())
+    Public Sub GetTagData(ByRef TagData As Byte())
         ReDim TagData(mTagData.Length - 1)
         System.Array.Copy(mTagData, TagData, mTagData.Length)
     End Sub
