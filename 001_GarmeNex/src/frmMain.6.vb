@@ -88,10 +88,10 @@ Partial Public Class frmMain
                 VideoCam.Stop()
                 If ToolRecordToUpdate IsNot Nothing Then
 
-                    SaveImageCapture(Me.picTool.Image, PhotoFileNameToSave)
+                    VideoHelper.SaveImageCapture(Me.picTool.Image, PhotoFileNameToSave)
                     DBMgr.InsertPhotoForTool(ToolRecordToUpdate.ToolId, PhotoFileNameToSave)
                 Else
-                    SaveImageCapture(Me.picTool.Image, My.Settings.PhotoStorageLocation & "Photo.jpg")
+                    VideoHelper.SaveImageCapture(Me.picTool.Image, My.Settings.PhotoStorageLocation & "Photo.jpg")
 
                     DBMgr.InsertPhotoForTool(Me.lblTagID.Text, FileName)
                 End If

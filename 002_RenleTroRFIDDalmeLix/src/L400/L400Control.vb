@@ -188,6 +188,18 @@ Public Class L400Control
         End Set
     End Property
 
+    ''' <summary>
+    ''' True connects through the reader's USB port, seen as a serial port, instead of Ethernet. Read
+    ''' at each (re)connect.
+    ''' </summary>
+    Public Property UseUSB() As Boolean
+
+    Public ReadOnly Property L400Comm() As L400Comm
+        Get
+            Return mL400
+        End Get
+    End Property
+
     Public Overrides ReadOnly Property Name() As String
         Get
             Return CLASS_NAME
@@ -350,7 +362,14 @@ Public Class L400Control
         End If
 
         '1. Ethernet connect to the device
-        mL400.ConnectEthernet(mIPAddress, 4000)
+        If UseUSB Then
+            ' Over USB the reader is a serial port: the first port that answers as an L400 is used.
+            For Each Port As String In System.IO.Ports.SerialPort.GetPortNames()
+                If DetectReader(Port) Then mL400.ConnectSerial(Port, 115200) : Exit For
+            Next
+        Else
+            mL400.ConnectEthernet(mIPAddress, 4000)
+        End If
         If mL400.IsConnected = False Then
             'Log the error
         End If

@@ -417,6 +417,8 @@ Namespace Px
                                 ISOInventoryThreadEntry()
                             Case ReaderTask.GetReaderStatus
                                 UpdateReaderInformationThreadEntry()
+                            Case ReaderTask.SetOutput
+                                mP101.SetIO(mCurrentTask.OutputState)
 
                             Case ReaderTask.Idle
                                 ' Shutdown is also checked at the end of every pass. This wait

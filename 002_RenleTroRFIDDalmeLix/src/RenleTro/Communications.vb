@@ -171,6 +171,7 @@ Namespace Global.RenleTro.Communications
         Private mDataBits As Integer = 8
         Private mStopBits As System.IO.Ports.StopBits = System.IO.Ports.StopBits.One
         Private mPort As System.IO.Ports.SerialPort = Nothing
+        Private mClient As System.Net.Sockets.TcpClient = Nothing
         Private mLock As New Object
 
         Public Sub New()
@@ -187,7 +188,8 @@ Namespace Global.RenleTro.Communications
         Public Overrides ReadOnly Property IsConnected As Boolean
             Get
                 Dim Port As System.IO.Ports.SerialPort = Me.mPort
-                Return Port IsNot Nothing AndAlso Port.IsOpen
+                Dim Client As System.Net.Sockets.TcpClient = Me.mClient
+                Return (Port IsNot Nothing AndAlso Port.IsOpen) OrElse (Client IsNot Nothing AndAlso Client.Connected)
             End Get
         End Property
 
@@ -195,6 +197,18 @@ Namespace Global.RenleTro.Communications
             Me.Disconnect()
 
             Try
+                If Me.mComPort.StartsWith("tcp:") Then
+                    ' tcp:host:port is a serial line carried over TCP (a line converter, or the
+                    ' reader simulator where no serial device can be had).
+                    Dim Parts() As String = Me.mComPort.Split(":"c)
+                    Dim Client As New System.Net.Sockets.TcpClient(Parts(1), CInt(Parts(2)))
+                    Me.StartReceiving(Client.GetStream())
+                    SyncLock Me.mLock
+                        Me.mClient = Client
+                    End SyncLock
+                    Return True
+                End If
+
                 Dim Port As New System.IO.Ports.SerialPort(Me.mComPort, Me.mBaudRate, Me.mParity, Me.mDataBits, Me.mStopBits)
                 Port.Open()
 
@@ -234,12 +248,22 @@ Namespace Global.RenleTro.Communications
                     Me.mPort.Close()
                     Me.mPort = Nothing
                 End If
+                If Me.mClient IsNot Nothing Then
+                    Me.mClient.Close()
+                    Me.mClient = Nothing
+                End If
             End SyncLock
 
         End Sub
 
         Public Overloads Overrides Function Send(ByVal Data() As Byte, ByVal Count As Integer) As Boolean
             Try
+                Dim Client As System.Net.Sockets.TcpClient = Me.mClient
+                If Client IsNot Nothing Then
+                    Client.GetStream().Write(Data, 0, Count)
+                    Return True
+                End If
+
                 Dim Port As System.IO.Ports.SerialPort = Me.mPort
                 If Port Is Nothing Then Return False
 

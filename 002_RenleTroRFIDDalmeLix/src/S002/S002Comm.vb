@@ -301,7 +301,7 @@ Public Class S002Comm
             If Not ((Response.Data Is Nothing) OrElse (Response.Data.Count <> 1) OrElse (Response.Data(0).Length <> 4)) Then
 
                 IOStatus = New S00xIO
-                S00xIO.TryParse(Response.Data(0))
+                IOStatus = S00xIO.TryParse(Response.Data(0))
                 Success = True
 
                 '0x00 - both inputs are low 
@@ -1915,11 +1915,11 @@ Public Class S002Comm
         Return C270ReadBlocks(C270ReadType.UnselectedRW, FirstBlock, NumBlocks, FamilyCode, ApplicationNumber, 0, BlockData)
     End Function
 
-    Public Function C270SelectedReadBlocks(ByVal FirstBlock As Byte, ByVal NumBlocks As Byte, ByVal TimeSlot As Byte, ByVal BlockData() As Byte) As Boolean
+    Public Function C270SelectedReadBlocks(ByVal FirstBlock As Byte, ByVal NumBlocks As Byte, ByVal TimeSlot As Byte, ByRef BlockData() As Byte) As Boolean
         Return C270ReadBlocks(C270ReadType.SelectedRW, FirstBlock, NumBlocks, 0, 0, TimeSlot, BlockData)
     End Function
 
-    Public Function C270SelectedReadBlocks(ByVal FirstBlock As Byte, ByVal NumBlocks As Byte, ByVal TimeSlot As Byte, ByVal BlockData() As UInt32) As Boolean
+    Public Function C270SelectedReadBlocks(ByVal FirstBlock As Byte, ByVal NumBlocks As Byte, ByVal TimeSlot As Byte, ByRef BlockData() As UInt32) As Boolean
         Return C270ReadBlocks(C270ReadType.SelectedRW, FirstBlock, NumBlocks, 0, 0, TimeSlot, BlockData)
     End Function
 

@@ -213,6 +213,7 @@ Public Class S004Comm
                                 Case Else
                                     'unknown tag - should never happen
                             End Select
+                            ReturnValue = True
 
                         End If
 
