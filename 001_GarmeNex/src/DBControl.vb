@@ -363,7 +363,7 @@ Public Class DBControl
     ''' In this custom format '/' and ':' are replaced by the current culture's separators, and yyy
     ''' prints a four-digit year in full.
     ''' </summary>
-    Public Function DateToInsertValue(ByVal DateVal As Date, Optional ByVal DateFmt As String = "MM/dd/yyy hh:mm:ss") As String
+    Public Function DateToInsertValue(ByVal DateVal As Date, Optional ByVal DateFmt As String = "MM/dd/yyy HH:mm:ss") As String
         Return "'" & DateVal.ToString(DateFmt) & "'"
     End Function
     Public Function InsertWorkGroup(ByVal WorkGroup As String) As Boolean
