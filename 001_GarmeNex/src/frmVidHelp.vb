@@ -1,21 +1,20 @@
 ''' <summary>
 ''' Lists the video tutorials and opens the chosen one in the program Windows associates with
-''' its file type. The videos are files beside GarmeNex.exe, as the User's Guide is.
+''' its file type. The videos are the .wmv files beside GarmeNex.exe, as the User's Guide is.
 ''' </summary>
 Public Class frmVidHelp
-    ' The titles shown and the file each one opens, in the same order.
-    Private ReadOnly VideoTitles() As String = {"Signing In", "Checking Items In", "Checking Items Out", "Taking Pictures", "Tag Initialization", "Reports"}
-    Private ReadOnly VideoFiles() As String = {"SignIn.wmv", "CheckIn.wmv", "CheckOut.wmv", "TakingPictures.wmv", "TagInitialization.wmv", "Reports.wmv"}
 
     Private Sub frmVidHelp_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        lstVideos.Items.AddRange(VideoTitles)
+        For Each VideoFile As String In IO.Directory.GetFiles(Application.StartupPath, "*.wmv")
+            lstVideos.Items.Add(IO.Path.GetFileName(VideoFile))
+        Next
     End Sub
 
     Private Sub btnPlay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPlay.Click
         Dim VideoPath As String
         Try
             If lstVideos.SelectedIndex < 0 Then Return
-            VideoPath = Application.StartupPath & "\" & VideoFiles(lstVideos.SelectedIndex)
+            VideoPath = Application.StartupPath & "\" & lstVideos.SelectedItem
             If IO.File.Exists(VideoPath) Then
                 Process.Start(VideoPath)
             Else

@@ -142,9 +142,15 @@ Public Class FormsTests
 
     <Fact>
     Public Sub VidHelp_ListsTheTutorials()
+        Dim Video As String = Path.Combine(Application.StartupPath, "VidHelpTest.wmv")
+        File.WriteAllBytes(Video, New Byte() {})
         Dim Frm As New frmVidHelp
-        Frm.Show()
-        Assert.Contains("Checking Items In", Find(Of ListBox)(Frm, "lstVideos").Items.Cast(Of String))
+        Try
+            Frm.Show()
+        Finally
+            File.Delete(Video)
+        End Try
+        Assert.Contains("VidHelpTest.wmv", Find(Of ListBox)(Frm, "lstVideos").Items.Cast(Of String))
         Click(Frm, "btnClose")
         Assert.True(Frm.IsDisposed)
     End Sub
