@@ -12,6 +12,8 @@ RUN="$REPO/.run"
 OUT="$RUN/build/bin"
 NEWTON_PORT=8731
 mkdir -p "$RUN/logs" "$RUN/data/photos" "$RUN/data/backup" "$RUN/data/handheld"
+# The handheld database that Sync Handheld Database pushes (the program expects it to exist).
+[ -f "$RUN/data/handheld.sdf" ] || sqlite3 "$RUN/data/handheld.sdf" < 001_GarmeNex/db/handheld.sql
 
 build() {
     echo "Building $1"

@@ -116,7 +116,7 @@ Partial Public Class frmMain
     ''' The sender must be a ListView whose item Tag holds a ToolRecord. The work group's records
     ''' are reloaded after the dialog closes so that any edits show up.
     ''' </summary>
-    Private Sub EditItemFromMainScreen(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub EditItemFromMainScreen(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvTemplate.DoubleClick
         Dim lvParent As ListView = sender
         Dim ItemRec As ToolRecord = Nothing
         If (lvparent.SelectedItems IsNot Nothing) AndAlso (lvparent.SelectedItems.Count > 0) Then

@@ -73,6 +73,9 @@ Partial Class frmSetup
         Me.txtNMVPW = New System.Windows.Forms.TextBox()
         Me.btnSave = New System.Windows.Forms.Button()
         Me.btnCancel = New System.Windows.Forms.Button()
+        Me.btnSyncHandHeld = New System.Windows.Forms.Button()
+        Me.btnLoadToolTable = New System.Windows.Forms.Button()
+        Me.btnViewLogs = New System.Windows.Forms.Button()
         Me.grpDatabase.SuspendLayout()
         Me.grpStation.SuspendLayout()
         Me.grpTimeouts.SuspendLayout()
@@ -547,12 +550,42 @@ Partial Class frmSetup
         Me.btnCancel.Text = "Cancel"
         Me.btnCancel.UseVisualStyleBackColor = True
         '
+        'btnSyncHandHeld
+        '
+        Me.btnSyncHandHeld.Location = New System.Drawing.Point(12, 502)
+        Me.btnSyncHandHeld.Name = "btnSyncHandHeld"
+        Me.btnSyncHandHeld.Size = New System.Drawing.Size(150, 23)
+        Me.btnSyncHandHeld.TabIndex = 8
+        Me.btnSyncHandHeld.Text = "Sync Handheld Database"
+        Me.btnSyncHandHeld.UseVisualStyleBackColor = True
+        '
+        'btnLoadToolTable
+        '
+        Me.btnLoadToolTable.Location = New System.Drawing.Point(170, 502)
+        Me.btnLoadToolTable.Name = "btnLoadToolTable"
+        Me.btnLoadToolTable.Size = New System.Drawing.Size(120, 23)
+        Me.btnLoadToolTable.TabIndex = 9
+        Me.btnLoadToolTable.Text = "Load Tool Table"
+        Me.btnLoadToolTable.UseVisualStyleBackColor = True
+        '
+        'btnViewLogs
+        '
+        Me.btnViewLogs.Location = New System.Drawing.Point(298, 502)
+        Me.btnViewLogs.Name = "btnViewLogs"
+        Me.btnViewLogs.Size = New System.Drawing.Size(120, 23)
+        Me.btnViewLogs.TabIndex = 10
+        Me.btnViewLogs.Text = "Handheld Logs"
+        Me.btnViewLogs.UseVisualStyleBackColor = True
+        '
         'frmSetup
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.btnCancel
         Me.ClientSize = New System.Drawing.Size(780, 538)
+        Me.Controls.Add(Me.btnViewLogs)
+        Me.Controls.Add(Me.btnLoadToolTable)
+        Me.Controls.Add(Me.btnSyncHandHeld)
         Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.btnSave)
         Me.Controls.Add(Me.grpMachineVision)
@@ -634,4 +667,7 @@ Partial Class frmSetup
     Friend WithEvents txtNMVPW As System.Windows.Forms.TextBox
     Friend WithEvents btnSave As System.Windows.Forms.Button
     Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents btnSyncHandHeld As System.Windows.Forms.Button
+    Friend WithEvents btnLoadToolTable As System.Windows.Forms.Button
+    Friend WithEvents btnViewLogs As System.Windows.Forms.Button
 End Class

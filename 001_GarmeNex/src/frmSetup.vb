@@ -84,4 +84,23 @@ Public Class frmSetup
         Me.Close()
     End Sub
 
+    ''' <summary>
+    ''' The three handheld and tool-file jobs run with the saved settings, not with unsaved edits
+    ''' in this window. The sync and the tool load run inside their window's Load and close it.
+    ''' </summary>
+    Private Sub btnSyncHandHeld_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSyncHandHeld.Click
+        Dim frmSynch As New frmSynchHandHeld
+        frmSynch.ShowDialog()
+    End Sub
+
+    Private Sub btnLoadToolTable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoadToolTable.Click
+        Dim frmLoad As New frmLoadToolTable
+        frmLoad.ShowDialog()
+    End Sub
+
+    Private Sub btnViewLogs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnViewLogs.Click
+        Dim frmLogs As New frmViewLogs
+        frmLogs.Show()
+    End Sub
+
 End Class

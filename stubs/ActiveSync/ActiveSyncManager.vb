@@ -41,14 +41,14 @@ Namespace MellelioCommon
         End Property
 
         ''' <summary>
-        ''' Copies a desktop file to the handheld under its own name. A name without a folder is
-        ''' taken from the program's folder. With FailIfExists False a file of that name on the
+        ''' Copies a desktop file to the handheld under its own name. A relative name that is not
+        ''' found from the current folder is taken from the program's folder. With FailIfExists False a file of that name on the
         ''' handheld is replaced. Returns the file's path on the handheld, or "" when nothing was
         ''' copied: the desktop file is missing, or FailIfExists is True and the handheld has the
         ''' file already. Throws when the handheld is not connected.
         ''' </summary>
         Public Function CopyFileToHandHeld(ByVal FileName As String, ByVal FailIfExists As Boolean) As String
-            Dim Source As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, FileName)
+            Dim Source As String = If(File.Exists(FileName), Path.GetFullPath(FileName), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, FileName))
             Dim Target As String = Path.Combine(ConnectedFolder(), NameOnly(FileName))
 
             If Not File.Exists(Source) OrElse (FailIfExists AndAlso File.Exists(Target)) Then
