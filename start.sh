@@ -72,6 +72,12 @@ mkdir -p "$USERCFG"
     echo '</configuration>'
 } >"$USERCFG/user.config"
 
+# With no sound card Mono's system sounds never finish playing and each one keeps a thread busy:
+# ALSA plays them into its null device.
+export XDG_CONFIG_HOME="$RUN/home/config"
+mkdir -p "$XDG_CONFIG_HOME/alsa"
+echo 'pcm.!default { type null }' >"$XDG_CONFIG_HOME/alsa/asoundrc"
+
 export GARMENEX_HANDHELD_DIR="$RUN/data/handheld"
 export MONO_IOMAP=all
 cd "$RUN/data"
