@@ -5,14 +5,15 @@
 #   stubs/pg.sh stop    stop it
 #   stubs/pg.sh status  exit 0 when it runs
 # Data lives in .run/pg (or /tmp/garmenex-pg-<hash> when the postgres user cannot reach the
-# checkout). GARMENEX_PG_PORT (default 5439) and GARMENEX_PG_DATA override port and folder.
+# checkout). GARMENEX_PG_PORT (default 5439) and GARMENEX_PG_DATA override port and folder;
+# GARMENEX_PG_DB (default garmenex) names the database and its role (the tests use their own).
 # PostgreSQL refuses to run as root, so as root its programs run as the postgres user.
 set -euo pipefail
 
 REPO="$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)"
 BIN="$(ls -d /usr/lib/postgresql/*/bin | sort -V | tail -n 1)"
 PORT="${GARMENEX_PG_PORT:-5439}"
-DB=garmenex
+DB="${GARMENEX_PG_DB:-garmenex}"
 
 as_pg() {
     if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else "$@"; fi

@@ -321,10 +321,12 @@ Partial Public Class frmMain
 
                 If Not found Then
 
-                    Globals.DBMgr.InsertWorkGroup(Globals.CurrentWorkGroup)
+                    ' SetWorkGroups selects a rebuilt tab, which changes CurrentWorkGroup.
+                    Dim WorkPackage As String = Globals.CurrentWorkGroup
+                    Globals.DBMgr.InsertWorkGroup(WorkPackage)
                     SetWorkGroups()
                     For Each tp As TabPage In tcMain.TabPages
-                        If tp.Text.ToUpper = Globals.CurrentWorkGroup.ToUpper Then
+                        If tp.Text.ToUpper = WorkPackage.ToUpper Then
                             tcMain.SelectedTab = tp
                             Exit For
                         End If

@@ -548,7 +548,10 @@ Partial Public Class frmMain
     Private Sub SignInToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SignInToolStripMenuItem1.Click
         Dim Emp As EmployeeRecord
         Try
+            ' While the badge scan runs, tag reads are looked up as employees, as at start-up.
+            Globals.CurrentState = Globals.AppState.EmployeeBadge
             Emp = ScanBadge(True, "")
+            Globals.CurrentState = Globals.AppState.IDLE
 
             If Emp IsNot Nothing Then
 
@@ -570,7 +573,9 @@ Partial Public Class frmMain
         Dim Emp As EmployeeRecord
         Try
 
+            Globals.CurrentState = Globals.AppState.EmployeeBadge
             Emp = ScanBadge(True, "")
+            Globals.CurrentState = Globals.AppState.IDLE
 
             If Emp IsNot Nothing Then
 

@@ -232,6 +232,9 @@ End Class
 Public Class ProgramDatabase
     Implements IDisposable
 
+    ' The tests' own database beside the one the start command's program uses (stubs/pg.sh).
+    Public Const ConnectionString As String = "Host=127.0.0.1;Port=5439;Database=garmenex_test;Username=garmenex_test;Password=garmenex_test"
+
     Private Shared ReadOnly Gate As New Object
     Private Shared Users As Integer
     Private Shared Started As Boolean
@@ -247,7 +250,9 @@ Public Class ProgramDatabase
     End Sub
 
     Private Function RunPg(Command As String) As Integer
-        Using P As Process = Process.Start(New ProcessStartInfo("bash", """" & PgScript & """ " & Command) With {.UseShellExecute = False})
+        Dim Info As New ProcessStartInfo("bash", """" & PgScript & """ " & Command) With {.UseShellExecute = False}
+        Info.EnvironmentVariables("GARMENEX_PG_DB") = "garmenex_test"
+        Using P As Process = Process.Start(Info)
             P.WaitForExit()
             Return P.ExitCode
         End Using
@@ -258,13 +263,19 @@ Public Class ProgramDatabase
             If Not Counted Then
                 Counted = True
                 Users += 1
-                If PgScript IsNot Nothing AndAlso RunPg("status") <> 0 Then
-                    Started = True
+                If PgScript IsNot Nothing Then
+                    Started = RunPg("status") <> 0
                     Assert.Equal(0, RunPg("start"))
                 End If
             End If
             If Globals.DBMgr Is Nothing Then
-                Globals.DBMgr = New DBControl("Host=127.0.0.1;Port=5439;Database=garmenex;Username=garmenex;Password=garmenex")
+                Globals.DBMgr = New DBControl(ConnectionString)
+                ' DBControl shows its status on the program's default frmMain (My.Forms), here a
+                ' hidden form of its own whose start-up badge prompt would open 3 s later.
+                Const ALL As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static Or Reflection.BindingFlags.Instance
+                Dim Forms As Object = GetType(frmMain).Assembly.GetType("GarmeNex.My.MyProject").GetProperty("Forms", ALL).GetValue(Nothing)
+                Dim Hidden As Object = Forms.GetType.GetField("m_frmMain").GetValue(Forms)
+                If Hidden IsNot Nothing Then CType(GetType(frmMain).GetProperty("tmrStartUp", ALL).GetValue(Hidden), Timer).Enabled = False
             End If
         End SyncLock
     End Sub

@@ -16,7 +16,7 @@ Imports Xunit
 Public Class JoinedPartsTests
     Implements IClassFixture(Of ProgramDatabase), IDisposable
 
-    Private Const PgConnection As String = "Host=127.0.0.1;Port=5439;Database=garmenex;Username=garmenex;Password=garmenex"
+    Private Const PgConnection As String = ProgramDatabase.ConnectionString
     Private ReadOnly Dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "J" & Guid.NewGuid.ToString("N"))).FullName
 
     Public Sub New(Db As ProgramDatabase)
