@@ -379,7 +379,7 @@ Public Class ProgramJobsTests
             P.Click("btnCheckInTools")
             Assert.StartsWith("Enter Work Package:", P.Dialogs(1))
             Assert.Equal(1, H.Count("SELECT 1 FROM WorkGroups WHERE WorkGroup = @p0", P.Id & "WP"))
-            Assert.Contains(P.Id & "WP", P.Member(Of TabControl)("tcMain").TabPages.Cast(Of TabPage).Select(Function(T) T.Text))
+            Assert.Equal(P.Id & "WP", P.Member(Of TabControl)("tcMain").SelectedTab.Text)
             Assert.True(Panel(P))
         End Using
     End Sub
