@@ -1988,10 +1988,6 @@ Namespace Px
             End Get
         End Property
 
-        ''' <summary>
-        ''' Select Case matches by value, so the out-of-order Case 15 below works like any other
-        ''' case.
-        ''' </summary>
         Private Shared ReadOnly Property ErrorMsg(ByVal ErrCode As Integer) As String
             Get
                 Select Case ErrCode
@@ -2042,8 +2038,7 @@ Namespace Px
                     Case 142
                         Return "Command Not Allowed in a Network Configuration"
 
-                    ' Code 15 also appears in ISOErrorMsg, with a different meaning.
-                    Case 15 : Return "No Chip to Scan"
+                    Case 143 : Return "No Chip to Scan"
                     Case 150 : Return "No Pins Allocated!"
                     Case 160 : Return "Unknown Command"
                     Case 162 : Return "Incorrect Setup"

@@ -2466,7 +2466,7 @@ Public Class S002Comm
                 Case &H8E
                     Return "Command Not Allowed in a Network Configuration"
 
-                Case &HF
+                Case &H8F
                     Return "No Chip to Scan"
 
                 Case &H96
