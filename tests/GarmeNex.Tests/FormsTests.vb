@@ -27,11 +27,8 @@ Public Class FormsTests
         Application.DoEvents()
     End Sub
 
-    ''' <summary>
-    ''' The program's My.Settings (its class is Friend to the program).
-    ''' </summary>
     Private Shared Function Settings() As ApplicationSettingsBase
-        Return CType(GetType(frmSetup).Assembly.GetType("GarmeNex.My.MySettings").GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
+        Return ProgramHarness.ProgramSettings()
     End Function
 
     Private Shared Function PngBytes(Width As Integer, Height As Integer) As Byte()

@@ -28,7 +28,7 @@ Public Class JoinedPartsTests
     End Sub
 
     Private Shared Function Settings() As ApplicationSettingsBase
-        Return CType(GetType(frmSetup).Assembly.GetType("GarmeNex.My.MySettings").GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
+        Return ProgramHarness.ProgramSettings()
     End Function
 
     ''' <summary>
