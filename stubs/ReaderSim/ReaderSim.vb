@@ -288,7 +288,7 @@ Module ReaderSim
         For Each Value As String In {
                 "StandaloneMode=00", "ISOAlikeWritingTiming=0000", "IO=" & If(Proto = "px", "00", "0000"),
                 "STANDALONE_SETTINGS=30", "RF_POWER=01", "SERIAL_GET_CONFIG=" & CByte(L4.BaudRates.BAUD_115200).ToString("X2"),
-                "ETHERNET_GET_CONFIG=007F000001FF000000000000000000000000", "HEARTBEAT_GET_CONFIG=00",
+                "ETHERNET_GET_CONFIG=007F000001FF0000000000000000000000", "HEARTBEAT_GET_CONFIG=00",
                 "PWD_CHECK_GET_CONFIG=00", "SYSTEM_SET_INFORMATION=000000", "LCD_BACKLIGHT=00",
                 "LCD_MODE=" & CByte(L4.LCDMode.OFF).ToString("X2"), "TAG_GET_PARAM=0000", "EVENT_GET_MASK=00000000",
                 "READ_GET_MODE_MASK=0000", "READ_GET_MODE_PARAM=0000"}
@@ -464,8 +464,9 @@ Module ReaderSim
                 Return Reply
             Case P.CommandId.C270_INVENTORY
                 ' [00][00][family][application][slots][count-1][first][max rounds][max chips]:
-                ' one record per chip, its blocks, for at most max chips.
-                Return Present().Where(Function(T) Not T.Halted).Take(D(8)).Select(Function(T) C270Blocks(T, D(6), D(5) + 1)).ToList()
+                ' for at most max chips, one record per block read, the chip's blocks in turn.
+                Return Present().Where(Function(T) Not T.Halted).Take(D(8)).SelectMany(
+                    Function(T) Enumerable.Range(D(6), D(5) + 1).Select(Function(Block) C270Blocks(T, Block, 1))).ToList()
             Case Else : Throw New ReaderError(P.ErrorId.UnknownCommand)
         End Select
         Return New Byte() {}
@@ -585,7 +586,11 @@ Module ReaderSim
         If T Is Nothing Then Return Nothing
 
         Select Case Cmd
-            Case ISO.CommandId.ReadSingleBlock : Return ReadBlocks(T, D(At), 1)
+            Case ISO.CommandId.ReadSingleBlock
+                ' S004 and Px readers send a single block last byte first.
+                Dim Block() As Byte = ReadBlocks(T, D(At), 1)
+                If (Proto = "s004" OrElse Proto = "px") AndAlso Block.Length = 5 Then Array.Reverse(Block, 1, 4)
+                Return Block
             Case ISO.CommandId.ReadMultipleBlocks : Return ReadBlocks(T, D(At), D(At + 1) + 1)
             Case ISO.CommandId.WriteSingleBlock : Return WriteBlocks(T, D(At), 1, D, At + 1)
             Case ISO.CommandId.WriteMultipleBlocks : Return WriteBlocks(T, D(At), D(At + 1) + 1, D, At + 2)

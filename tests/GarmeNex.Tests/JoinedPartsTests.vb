@@ -8,7 +8,7 @@ Imports GarmeNex
 Imports Xunit
 
 ''' <summary>
-''' The parts that nothing opened before (issue 11), each started the way a user starts it: the
+''' The parts that nothing opened before, each started the way a user starts it: the
 ''' handheld sync, the tool file load and the handheld log viewer from the Settings window, and the
 ''' tool editor by double-clicking the main list. The handheld database is SQLite under the SQL
 ''' Server Compact name, the handheld a folder (stubs/ActiveSync).

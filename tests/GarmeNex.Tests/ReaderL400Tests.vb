@@ -41,6 +41,8 @@ Public Class ReaderL400Tests
             Dim Ethernet As EthernetConfig = Nothing
             Dim EthernetState As EthernetStatus = Nothing
             Dim USB As USBStatus = Nothing
+            Assert.True(Reader.EthernetGetConfig(Ethernet))
+            Assert.Equal("127.0.0.1", Ethernet.IPAddressString)
             Assert.True(Reader.EthernetSetConfig(New EthernetConfig With {.IPAddress = &H0A00A8C0UI, .NetworkMask = &HFFFFFFUI}))
             Assert.True(Reader.EthernetGetConfig(Ethernet))
             Assert.Equal("192.168.0.10", Ethernet.IPAddressString)

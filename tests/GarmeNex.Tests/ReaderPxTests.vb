@@ -64,9 +64,10 @@ Public Class ReaderPxTests
             Assert.True(Reader.C240ReadProtection(Protection))
             Assert.Equal(0UL, Protection)
 
-            ' The reader answers the C270 inventory (PxComm does not read the chips out of it yet).
+            ' The C270 inventory rebuilds each chip's UID from its blocks 0 and 1.
             Dim C270Tags As List(Of ULong) = Nothing
             Assert.True(Reader.C270Inventory(C270Tags))
+            Assert.Equal(New ULong() {UID1, UID2}, C270Tags)
             Reader.Disconnect()
         End Using
     End Sub
@@ -88,6 +89,8 @@ Public Class ReaderPxTests
             Assert.True(Reader.ISOWriteTagBuffer(20, 20, Written, 4, True))
             Assert.True(Reader.ISOReadTagBuffer(UID1, 20, 20, Data))
             Assert.Equal(Written, Data)
+            Assert.True(Reader.ISOReadSingleBlock(UID1, 0, Data, 4))
+            Assert.Equal(New Byte() {&H11, &H22, &H33, &H44}, Data)
 
             Dim Response As ISO.ISO15693Response = Nothing
             Assert.True(Reader.ISOCmdExec(PxISO15693CommandFlags.WaitReply, ReaderS002Tests.Nxp(&HA2, UID1), Response))

@@ -55,9 +55,9 @@ Public Class ReaderS004Tests
             Assert.True(Reader.ISOWriteTagBuffer(UID2, 10, 3, Written, 4, True))
             Assert.True(Reader.ISOReadTagBuffer(UID2, 10, 3, Data, 4))
             Assert.Equal(Written, Data)
-            ' A single block comes back last byte first; unaddressed, the first tag answers.
+            ' A single block, in the tag's memory order; unaddressed, the first tag answers.
             Assert.True(Reader.ISOReadSingleBlock(0, Data, 4))
-            Assert.Equal(New Byte() {&H44, &H33, &H22, &H11}, Data)
+            Assert.Equal(New Byte() {&H11, &H22, &H33, &H44}, Data)
 
             Assert.True(Reader.ISOWriteAFI(UID1, 7, False))
             Assert.True(Reader.ISOLockAFI(UID1, False))

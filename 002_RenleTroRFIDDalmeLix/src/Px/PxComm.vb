@@ -1899,7 +1899,22 @@ Namespace Px
                         FirstArray = False
                         FirstArrayIndex = 0
 
+                        ' One record per block read: NumBlocks records from FirstBlock for each
+                        ' chip. A chip's UID is its block 0 (low half) and block 1 (high half).
+                        Dim Index As Integer = 0
                         For Each Data As Byte() In Rsp.Data
+                            Select Case FirstBlock + Index Mod NumBlocks
+                                Case 0
+                                    FirstArray = True
+                                    FirstArrayIndex = Index
+                                Case 1
+                                    If FirstArray Then
+                                        C270Tags.Add((CULng(New NSN.Utility.ByteReader(Data).ReadUInt32()) << 32) Or
+                                                     New NSN.Utility.ByteReader(Rsp.Data(FirstArrayIndex)).ReadUInt32())
+                                        FirstArray = False
+                                    End If
+                            End Select
+                            Index += 1
                         Next
                         Result = True
                     End If
