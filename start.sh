@@ -59,13 +59,13 @@ cp stubs/GarmeNex.exe.config "$APP/GarmeNex.exe.config"
 cp -n "$OUT/SqlServerStandIn/debug/"*.dll "$APP/"
 cp "$OUT/SqlServerStandIn/debug/SqlServerStandIn.dll" "$APP/"
 
-# Mono takes user-scoped settings only from the user's user.config and ignores their values in
-# GarmeNex.exe.config, so the userSettings of stubs/GarmeNex.exe.config are also written there, in
-# a home of the run's own: $XDG_DATA_HOME/<company>/<exe>_Url_<SHA-1 of the exe's file URL>/.
+# The program keeps its user-scoped settings in the user's user.config, in a home of the run's own:
+# $XDG_DATA_HOME/<company>/<exe>_Url_<SHA-1 of the exe's file URL>/. Where none is saved yet, the
+# userSettings of stubs/GarmeNex.exe.config are written there.
 export XDG_DATA_HOME="$RUN/home"
 USERCFG="$XDG_DATA_HOME/GarmeNex/GarmeNex.exe_Url_$(printf '%s' "file://$APP/GarmeNex.exe" | sha1sum | cut -c1-40)"
 mkdir -p "$USERCFG"
-{
+[ -f "$USERCFG/user.config" ] || {
     echo '<?xml version="1.0" encoding="utf-8"?>'
     echo '<configuration>'
     sed -n '/<userSettings>/,/<\/userSettings>/p' stubs/GarmeNex.exe.config

@@ -54,9 +54,15 @@ Public Class FormsTests
             Assert.Equal("L400", Settings()("ReaderType"))
             Assert.Equal(9, Settings()("MessageTimeOutSeconds"))
             Assert.Equal(True, Settings()("UseMachineVision"))
+
+            ' Saved: a new instance of the settings class reads them back from user.config.
+            Dim Saved As ApplicationSettingsBase = CType(Activator.CreateInstance(Settings().GetType()), ApplicationSettingsBase)
+            Assert.Equal("Cart-A2", Saved("CartID"))
+            Assert.Equal(9, Saved("MessageTimeOutSeconds"))
         Finally
             Settings.Reset()
         End Try
+        Assert.Equal("Cart1", Settings()("CartID"))
     End Sub
 
     <Fact>
