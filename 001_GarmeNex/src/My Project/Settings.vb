@@ -42,12 +42,13 @@ Namespace My
         End Function
 
         ''' <summary>
-        ''' The settings element of one group in a config file's section, or Nothing.
+        ''' The setting elements of one group in a config file's section; none where the file or the
+        ''' group is missing.
         ''' </summary>
-        Private Shared Function Setting(ByVal File As String, ByVal Section As String, ByVal Group As String, ByVal Name As String) As XElement
-            If Not IO.File.Exists(File) Then Return Nothing
-            Dim Settings As XElement = XDocument.Load(File).Root.Element(Section)?.Element(Group)
-            Return Settings?.Elements("setting").FirstOrDefault(Function(S) S.@name = Name)
+        Private Shared Function Settings(ByVal File As String, ByVal Section As String, ByVal Group As String) As IEnumerable(Of XElement)
+            If Not IO.File.Exists(File) Then Return Enumerable.Empty(Of XElement)()
+            Dim Found As XElement = XDocument.Load(File).Root.Element(Section)?.Element(Group)
+            Return If(Found Is Nothing, Enumerable.Empty(Of XElement)(), Found.Elements("setting").ToList())
         End Function
 
         Private Shared Function IsUserScoped(ByVal P As SettingsProperty) As Boolean
@@ -57,10 +58,11 @@ Namespace My
         Public Overrides Function GetPropertyValues(ByVal Context As SettingsContext, ByVal Properties As SettingsPropertyCollection) As SettingsPropertyValueCollection
             Dim Values As New SettingsPropertyValueCollection
             Dim Group As String = CStr(Context("GroupName"))
+            Dim UserValues As IEnumerable(Of XElement) = Settings(UserConfig(), "userSettings", Group).Concat(Settings(ExeConfig(), "userSettings", Group))
+            Dim ApplicationValues As IEnumerable(Of XElement) = Settings(ExeConfig(), "applicationSettings", Group)
             For Each P As SettingsProperty In Properties
                 Dim Value As New SettingsPropertyValue(P)
-                Dim Saved As XElement = If(IsUserScoped(P), Setting(UserConfig(), "userSettings", Group, P.Name), Nothing)
-                If Saved Is Nothing Then Saved = Setting(ExeConfig(), If(IsUserScoped(P), "userSettings", "applicationSettings"), Group, P.Name)
+                Dim Saved As XElement = If(IsUserScoped(P), UserValues, ApplicationValues).FirstOrDefault(Function(S) S.@name = P.Name)
                 If Saved IsNot Nothing Then
                     Value.SerializedValue = Saved.Element("value").Value
                     Value.IsDirty = False
