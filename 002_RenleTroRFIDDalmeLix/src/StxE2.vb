@@ -53,7 +53,8 @@ Public Class StxE2
     End Sub
 
     Public Sub Disconnect()
-        If Me.mRdrCom IsNot Nothing AndAlso Me.mRdrCom.IsConnected Then
+        ' A link that dropped by itself is released too, so its handler no longer feeds this one.
+        If Me.mRdrCom IsNot Nothing Then
             RemoveHandler Me.mRdrCom.DataRx, AddressOf Me.mRdrCom_DataRx
             Me.mRdrCom.Disconnect()
 

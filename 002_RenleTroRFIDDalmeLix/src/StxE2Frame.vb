@@ -143,10 +143,10 @@ Public Class StxE2Frame
     End Property
 
     ''' <summary>
-    ''' Each variable-length chunk counts one extra length byte. The total must fit in a byte
-    ''' (0-255) for CByte.
+    ''' Each variable-length chunk counts one extra length byte. Only a fixed-length frame writes
+    ''' it into its length byte, so only there must it fit in a byte.
     ''' </summary>
-    Public ReadOnly Property DataLen As Byte
+    Public ReadOnly Property DataLen As Integer
         Get
             Dim PayloadLen As Integer = 0
             Dim Bytes As Byte()
@@ -163,7 +163,7 @@ Public Class StxE2Frame
 
             End If
 
-            Return CByte(PayloadLen)
+            Return PayloadLen
         End Get
     End Property
 
@@ -225,8 +225,9 @@ Public Class StxE2Frame
 
 
     ''' <summary>
-    ''' Writes the fixed-length layout: the length byte is DataLen and the chunks are copied back to
-    ''' back.
+    ''' Writes the fixed-length layout (the length byte is DataLen and the chunks are copied back to
+    ''' back) or, for IsVariableLength, the FFh marker, each chunk after its length byte and the
+    ''' closing FFh.
     ''' </summary>
     Public Function GetFrameBytes() As Byte()
         Dim BufIndex As Integer = 0
@@ -238,13 +239,15 @@ Public Class StxE2Frame
             Case StxE2FrameType.STANDARD, StxE2FrameType.NOTSECURED
                 FrameBytes(1) = Me.mAdrs
                 FrameBytes(2) = Me.mFrameId
-                FrameBytes(3) = Me.DataLen
+                FrameBytes(3) = If(Me.mIsVariableLength, CByte(&HFF), Me.DataLen)
                 BufIndex = 4
 
                 For Each Bytes As Byte() In Me.mData
+                    If Me.mIsVariableLength Then FrameBytes(BufIndex) = CByte(Bytes.Length) : BufIndex += 1
                     Array.Copy(Bytes, 0, FrameBytes, BufIndex, Bytes.Length)
                     BufIndex += Bytes.Length
                 Next
+                If Me.mIsVariableLength Then FrameBytes(BufIndex) = &HFF
 
                 If Me.FrameType = StxE2FrameType.STANDARD Then
                     ' The CRC covers every byte after the header up to the CRC field: Offset 1,
@@ -256,13 +259,15 @@ Public Class StxE2Frame
 
             Case StxE2FrameType.NOTADDRESSED, StxE2FrameType.FASTMODE
                 FrameBytes(1) = Me.mFrameId
-                FrameBytes(2) = Me.DataLen
+                FrameBytes(2) = If(Me.mIsVariableLength, CByte(&HFF), Me.DataLen)
                 BufIndex = 3
 
                 For Each Bytes As Byte() In Me.mData
+                    If Me.mIsVariableLength Then FrameBytes(BufIndex) = CByte(Bytes.Length) : BufIndex += 1
                     Array.Copy(Bytes, 0, FrameBytes, BufIndex, Bytes.Length)
                     BufIndex += Bytes.Length
                 Next
+                If Me.mIsVariableLength Then FrameBytes(BufIndex) = &HFF
 
                 If Me.FrameType = StxE2FrameType.NOTADDRESSED Then
                     ' Same span: a NOTADDRESSED frame with 2 data bytes is 7 long, with the CRC
@@ -462,6 +467,8 @@ Public Class StxE2Frame
 
         End If
 
+        ' A variable-length frame is complete only once any CRC after its closing FFh is there.
+        If Bytes.Length < frame.FrameLength Then Return Nothing
         ' FrameLength, recomputed from the parsed fields, gives where the next frame begins.
         FrameLen = Bytes.Length - frame.FrameLength
 

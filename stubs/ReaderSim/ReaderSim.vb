@@ -47,8 +47,6 @@ Imports L4 = RenleTro.RFID.DalmeLix.L400
 Module ReaderSim
 
     Private Const MEMORY_SIZE As Integer = 256
-    ' A StxE2 reply's data length must fit in one byte: 21 inventory records of 11+1 bytes.
-    Private Const MAX_TAGS_PER_REPLY As Integer = 21
     Private Const MAX_EVENTS_PER_POLL As Integer = 4
     ' NXP ICODE SLI custom commands (manufacturer code 04h in front of the UID).
     Private Const NXP_SET_EAS As Byte = &HA2
@@ -435,9 +433,11 @@ Module ReaderSim
                 Next
                 Return U16(Halted)
             Case S2.CommandId.C270Refresh, S2.CommandId.C270ResetQuiet
+                ' Refresh: [time slots][action], answered for those slots; reset quiet: all slots.
                 ' -> [reserved slots][quiet slots][slots with chips][collision slots]
+                Dim Mask As Integer = If(Id = S2.CommandId.C270Refresh, (CInt(D(0)) << 8) Or D(1), &HFFFF)
                 If Id = S2.CommandId.C270ResetQuiet Then Present().ForEach(Sub(T) T.Halted = False)
-                Return U16(0).Concat(U16(Slots(Function(T) T.Halted, 16))).Concat(U16(Slots(Function(T) True, 16))).Concat(U16(0)).ToArray()
+                Return U16(0).Concat(U16(Slots(Function(T) T.Halted, 16) And Mask)).Concat(U16(Slots(Function(T) True, 16) And Mask)).Concat(U16(0)).ToArray()
             Case Else : Throw New ReaderError(S2.ErrorId.UNKNOWN_COMMAND)
         End Select
         Return New Byte() {}
@@ -483,9 +483,9 @@ Module ReaderSim
                 Return Prefix(Detect(), UIDBytes(Field(0)))
             Case S4.CommandId.ISOCmdExec
                 ' [request flags][ISO flags][ISO command][ISO data]; with the ISO option flag the
-                ' record starts with a success byte.
+                ' record starts with a success byte. The address flag says whether a UID is sent.
                 If D(2) = ISO.CommandId.Inventory Then Return Inventory()
-                Dim Reply() As Byte = IsoExec(D(2), D.Skip(3).ToArray(), Present())
+                Dim Reply() As Byte = IsoExec(D(2), D.Skip(3).ToArray(), Present(), (D(1) And ISO.RequestFlags.UID) <> 0)
                 If Reply Is Nothing Then Throw New ReaderError(S4.ErrorId.NoChipFound)
                 Return If((D(1) And ISO.RequestFlags.ISOCmdSet) <> 0, Prefix(ISO.IsoResponseFlagValue.Success, Reply), Reply)
             Case Else : Throw New ReaderError(S4.ErrorId.UnknownCommand)
@@ -497,7 +497,7 @@ Module ReaderSim
     ''' One record per tag in the field: [status][response flags][DSFID][UID].
     ''' </summary>
     Private Function Inventory() As List(Of Byte())
-        Return Present().Take(MAX_TAGS_PER_REPLY).Select(Function(T) New Byte() {0, 0, T.DSFID}.Concat(UIDBytes(T)).ToArray()).ToList()
+        Return Present().Select(Function(T) New Byte() {0, 0, T.DSFID}.Concat(UIDBytes(T)).ToArray()).ToList()
     End Function
 
     ''' <summary>
@@ -562,9 +562,10 @@ Module ReaderSim
     ''' One ISO 15693 request (command code and its data) to the tags in the field: the reply of the
     ''' tag it reaches, [response flags][data], or Nothing when no tag answers. A request is
     ''' addressed when it is long enough to hold a UID (least significant byte first) before its own
-    ''' parameters; the address flag is not trusted, as S004 sets it on unaddressed writes too.
+    ''' parameters, or when Addressed (the S004's address flag) says so: its first 8 bytes are then
+    ''' read as the UID, and a request too short for one is refused.
     ''' </summary>
-    Private Function IsoExec(ByVal Cmd As Byte, ByVal D() As Byte, ByVal Tags As List(Of Tag)) As Byte()
+    Private Function IsoExec(ByVal Cmd As Byte, ByVal D() As Byte, ByVal Tags As List(Of Tag), Optional ByVal Addressed As Boolean = False) As Byte()
         ' NXP custom commands carry the IC manufacturer code before the UID.
         Dim At As Integer = If(Cmd >= &HA0, 1, 0)
         Dim ParamLength As Integer
@@ -578,7 +579,7 @@ Module ReaderSim
             Case Else : ParamLength = 1
         End Select
         Dim T As Tag = Tags.FirstOrDefault()
-        If D.Length - At >= 8 + ParamLength Then
+        If Addressed OrElse D.Length - At >= 8 + ParamLength Then
             Dim UID As ULong = BitConverter.ToUInt64(D, At)
             T = Tags.Find(Function(X) X.UID = UID)
             At += 8

@@ -239,13 +239,21 @@ Public Class ReaderL400Tests
                 Sim.Send("DEL E0040100AABBCCDD")
                 Sim.Send("ADD E0040100AABBCCDD")
                 Assert.Equal(UID2, ReaderSimProcess.Next(Arrivals))
-                Control.AutoScanning = False
-                Assert.Equal(L400Control.ReaderTask.Idle, ReaderSimProcess.Next(Status))
-                Assert.Equal(0, Arrivals.Count)
+
+                ' The link is lost while scanning: once the worker has reconnected, it scans again.
+                Sim.Dispose()
+                Using Again As New ReaderSimProcess("l400", ReaderS002Tests.TAGS, 4000)
+                    ReaderSimProcess.WaitFor(Arrivals, Function(UID) UID = UID1)
+                    Assert.Equal(UID2, ReaderSimProcess.Next(Arrivals))
+                    Control.AutoScanning = False
+                    ReaderSimProcess.WaitFor(Status, Function(Task) Task = L400Control.ReaderTask.Idle)
+                    Assert.Equal(0, Arrivals.Count)
+                    Control.Shutdown()
+                End Using
             Finally
                 Control.Shutdown()
             End Try
-            Assert.Equal(L400Control.ReaderTask.Stopped, ReaderSimProcess.Next(Status))
+            ReaderSimProcess.WaitFor(Status, Function(Task) Task = L400Control.ReaderTask.Stopped)
         End Using
     End Sub
 

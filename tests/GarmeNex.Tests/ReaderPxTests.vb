@@ -98,6 +98,8 @@ Public Class ReaderPxTests
             Assert.False(Response.IsError)
             Assert.False(Reader.ISOCmdExec(PxISO15693CommandFlags.WaitReply, ReaderS002Tests.Nxp(&HA5, UID2), Response))
             Assert.Equal(CInt(ErrorId.NoChipFoundInField), Reader.LastStatusCode)
+            ' Two tags answer an inventory: that is no single reply.
+            Assert.False(Reader.ISOCmdExec(PxISO15693CommandFlags.WaitReply, New ISO.ISO15693Command(ISO.RequestFlags.HighDataRate, ISO.CommandId.Inventory), Response))
             Reader.Disconnect()
         End Using
     End Sub
@@ -133,6 +135,24 @@ Public Class ReaderPxTests
             Assert.True(Reader.GetIO(State))
             Assert.Equal(1, State)
             Reader.Disconnect()
+
+            ' Over the network: ISO scanning that a Stop interrupted goes on after the next Start.
+            Dim Network As New PxControl("127.0.0.1", Sim.Port, "Px")
+            AddHandler Network.RFIDTagsRead, Sub(s, TagList) Reads.Add(TagList)
+            AddHandler Network.StatusChange, Sub(s, Task) Status.Add(Task)
+            Network.Start()
+            Try
+                Network.ISOAutoScanning = True
+                ReaderSimProcess.WaitFor(Reads, Function(L) L.SequenceEqual({UID2}))
+                Network.Stop()
+                ReaderSimProcess.WaitFor(Status, Function(T) T = PxControl.ReaderTask.Stopped)
+                Do While Reads.TryTake(Nothing)
+                Loop
+                Network.Start()
+                ReaderSimProcess.WaitFor(Reads, Function(L) L.SequenceEqual({UID2}))
+            Finally
+                Network.StopWithWait()
+            End Try
         End Using
     End Sub
 

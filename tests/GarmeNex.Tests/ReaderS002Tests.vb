@@ -103,6 +103,8 @@ Public Class ReaderS002Tests
             Assert.False(Response.IsError)
             Assert.False(Reader.ISOCmdExec(S002ISO15693RequestType.ISO15693Request, Nxp(&HA5, UID1), Response))
             Assert.Equal(CInt(S002ISO15693Errors.NoTagWasRead), Reader.LastStatusCode)
+            ' Two tags answer an inventory: that is no single reply.
+            Assert.False(Reader.ISOCmdExec(S002ISO15693RequestType.ISO15693Request, New ISO.ISO15693Command(ISO.RequestFlags.HighDataRate, ISO.CommandId.Inventory), Response))
 
             ' An empty field is no error: no tags, status 0.
             Sim.Send("DEL E004010012345678")
@@ -164,6 +166,8 @@ Public Class ReaderS002Tests
             Assert.Equal(1, Total)
             Assert.True(Reader.C270ResetQuiet(Reserved, Quiet, WithChips, Collision))
             Assert.Equal(3US, WithChips)
+            Assert.True(Reader.C270Refresh(2US, C270RefreshAction.None, Reserved, Quiet, WithChips, Collision))
+            Assert.Equal(2US, WithChips)
             Assert.True(Reader.C270Select(0, 0, 16, Used, Unselected, Total))
             Assert.Equal(2, Total)
             Reader.Disconnect()

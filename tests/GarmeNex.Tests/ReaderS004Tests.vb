@@ -58,6 +58,12 @@ Public Class ReaderS004Tests
             ' A single block, in the tag's memory order; unaddressed, the first tag answers.
             Assert.True(Reader.ISOReadSingleBlock(0, Data, 4))
             Assert.Equal(New Byte() {&H11, &H22, &H33, &H44}, Data)
+            Assert.True(Reader.ISOWriteSingleBlock(2, New Byte() {9, 8, 7, 6}, 4, False))
+            Assert.True(Reader.ISOReadTagBuffer(UID1, 2, 1, Data, 4))
+            Assert.Equal(New Byte() {9, 8, 7, 6}, Data)
+            ' Two tags answer an inventory: that is no single reply.
+            Dim Response As ISO.ISO15693Response = Nothing
+            Assert.False(Reader.ISOCmdExec(S004ISO15693CommandFlags.WaitReply, New ISO.ISO15693Command(ISO.RequestFlags.HighDataRate, ISO.CommandId.Inventory), Response))
 
             Assert.True(Reader.ISOWriteAFI(UID1, 7, False))
             Assert.True(Reader.ISOLockAFI(UID1, False))

@@ -116,11 +116,24 @@ Public Class StxE2FrameTests
         Assert.True(F.IsVariableLength)
         Assert.Equal(New Byte()() {New Byte() {&HAA, &HBB}, New Byte() {}, New Byte() {&HCC}}, F.Data.ToArray())
         Assert.Equal(New Byte() {&H1E}, Held)
+        ' Written again, a parsed frame gives its own bytes.
+        Assert.Equal(New Byte() {&H1E, &H31, &HFF, &H2, &HAA, &HBB, &H0, &H1, &HCC, &HFF}, F.GetFrameBytes())
 
-        ' The CRC of a NOTADDRESSED frame follows the closing FFh.
-        Held = VariableReply(&H31, {&HAA}).Concat(New Byte() {&HE}).ToArray()
-        Assert.Equal(New Byte() {&HAA}, StxE2Frame.TryParse(Held).Data.Single())
+        ' The CRC of a NOTADDRESSED frame follows the closing FFh: without it the frame is not
+        ' complete yet.
+        Dim Reply() As Byte = VariableReply(&H31, {&HAA})
+        Held = Reply.Take(Reply.Length - 2).ToArray()
+        Assert.Null(StxE2Frame.TryParse(Held))
+        Assert.Equal(Reply.Length - 2, Held.Length)
+        Held = Reply.Concat(New Byte() {&HE}).ToArray()
+        F = StxE2Frame.TryParse(Held)
+        Assert.Equal(New Byte() {&HAA}, F.Data.Single())
         Assert.Equal(New Byte() {&HE}, Held)
+        Assert.Equal(Reply, F.GetFrameBytes())
+
+        ' The records may add up to more than a length byte holds.
+        Held = VariableReply(&H31, Enumerable.Repeat(New Byte(11) {}, 25).ToArray())
+        Assert.Equal(25, StxE2Frame.TryParse(Held).Data.Count)
 
         ' No closing FFh yet: the frame is incomplete and stays in the buffer.
         Held = {&HE, &H31, &HFF, &H2, &HAA, &HBB}

@@ -1492,7 +1492,7 @@ Namespace L400
                     ' The empty acknowledgement only means the reader accepted the request. The
                     ' tag's result comes back as the first polled event. The literal False is
                     ' passed ByRef, so the buffer-empty flag is thrown away.
-                    If EventsPoll(TagEvents, False) Then
+                    If EventsPoll(TagEvents, False) AndAlso TagEvents.Count > 0 Then
                         Dim TmpEvent As TagEvent
 
                         TmpEvent = TagEvents(0)
@@ -1557,7 +1557,7 @@ Namespace L400
             If TxCmdRxRsp(Cmd, Rsp) Then
                 If Rsp.DataLength = 0 Then
                     Dim TagEvents As New List(Of TagEvent)
-                    If EventsPoll(TagEvents, False) Then
+                    If EventsPoll(TagEvents, False) AndAlso TagEvents.Count > 0 Then
                         Dim TmpEvent As TagEvent
 
                         TmpEvent = TagEvents(0)
@@ -1617,7 +1617,7 @@ Namespace L400
             If TxCmdRxRsp(Cmd, Rsp) Then
                 If Rsp.DataLength = 0 Then
                     Dim TagEvents As New List(Of TagEvent)
-                    If EventsPoll(TagEvents, False) Then
+                    If EventsPoll(TagEvents, False) AndAlso TagEvents.Count > 0 Then
                         Dim TmpEvent As TagEvent
 
                         TmpEvent = TagEvents(0)

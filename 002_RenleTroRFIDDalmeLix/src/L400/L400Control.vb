@@ -469,6 +469,8 @@ Public Class L400Control
             'Kick message to the UI thread to indicate we have been connected
             mIsConnected = True
             RaiseEvent StatusChange(Me, ReaderTask.Idle)
+            ' Reading was stopped above: a reconnect while auto scanning starts it again.
+            If mAutoScanning Then mAutoScanning = False : ProcessCommandQueue(ControlCommands.AutoScanStart)
         Else
             ' Only a negative status code calls Shutdown. Any other failure leaves mIsConnected
             ' False and is retried by ThreadMain after its wait.
@@ -546,6 +548,7 @@ Public Class L400Control
             LCD = Nothing
         Catch ex As Exception
             Result = False
+            If LCD IsNot Nothing Then LCD.Disconnect()
         End Try
         Return Result
     End Function

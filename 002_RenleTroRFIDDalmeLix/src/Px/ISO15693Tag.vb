@@ -20,9 +20,10 @@ Namespace Px
                 Return CType(mBlockSize + 1, Byte)
             End Get
         End Property
-        Public ReadOnly Property ActualNumBlocks() As Byte
+        Public ReadOnly Property ActualNumBlocks() As Integer
             Get
-                Return CType(mNumBlocks + 1, Byte)
+                ' A tag of 256 blocks stores 255.
+                Return mNumBlocks + 1
             End Get
         End Property
         Public ReadOnly Property TotalMemory() As Integer

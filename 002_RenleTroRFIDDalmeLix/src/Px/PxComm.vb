@@ -564,9 +564,10 @@ Namespace Px
 
                 Else
 
-                    ' Waiting Pass command but did not get complete response.
+                    ' Waiting Pass command but did not get complete response: only a command sent
+                    ' without WaitReply succeeds without its one reply.
                     Rsp.SetData(Rsp.Data)
-                    Result = True
+                    Result = (RequestType And PxISO15693CommandFlags.WaitReply) = 0
                 End If
             End If
 
@@ -2195,8 +2196,9 @@ Namespace Px
             Catch ex As Exception
 
                 ' Any exception raised while sending or parsing is swallowed here. The method
-                ' returns False and mError keeps the value it already held, so LastStatusCode may
-                ' still describe an earlier command.
+                ' returns False with FAILED_TX, so LastStatusCode does not describe an earlier
+                ' command.
+                mError = CType(SRAD_ERROR.FAILED_TX, Integer)
                 Debug.WriteLine("Px: Exception in TxCmdRxRsp: " & ex.Message)
             End Try
 

@@ -113,14 +113,19 @@ Namespace Px
             mPxTasks = New Queue(Of ThreadTask)
             mInputLevelChangeEvent = New ManualResetEvent(False)
         End Sub
+        ''' <summary>
+        ''' A control made with an address has no serial port: it connects over the network.
+        ''' </summary>
         Public Sub New(ByVal IPAddress As String, ByVal Port As Integer, ByVal Name As String)
             Me.New()
+            mComPort = Nothing
             mIPAddress = IPAddress
             mIPPort = Port
             mControlName = Name
         End Sub
         Public Sub New(ByVal IPAddress As String, ByVal IPPort As Integer, ByVal UserName As String, ByVal Password As String, ByVal Name As String)
             Me.New()
+            mComPort = Nothing
             mIPAddress = IPAddress
             mIPPort = IPPort
             mUserName = UserName
@@ -273,10 +278,11 @@ Namespace Px
                 mPxTasks.Enqueue(StartTask)
                 ' New unsignalled events for each run, so a shutdown signal left by an earlier
                 ' Stop does not end this thread on its first pass.
+                ' The scan events follow the scan flags, which a Stop may have left set.
                 mShutdownP101ControlThread = New ManualResetEvent(False)
-                mISOAutoScanEvent = New ManualResetEvent(False)
-                mC270AutoScanEvent = New ManualResetEvent(False)
-                mAutoScanEvent = New ManualResetEvent(False)
+                mISOAutoScanEvent = New ManualResetEvent(mISOAutoScanning)
+                mC270AutoScanEvent = New ManualResetEvent(mC270AutoScanning)
+                mAutoScanEvent = New ManualResetEvent(mAutoScanning)
                 mPxControlThread = New Thread(AddressOf P101ControlThreadEntry)
                 mPxControlThread.Name = "P101 Control: " & mControlName
                 mPxControlThread.Start()
@@ -323,9 +329,11 @@ Namespace Px
         ''' </summary>
         ''' <param name="Task">Task to be performed</param>
         Public Sub StartTask(ByVal Task As ThreadTask)
-            ' Queued tasks are taken one per loop pass, in order.
+            ' Queued tasks are taken one per loop pass, in order. The worker uses the queue too.
             If mPxTasks IsNot Nothing Then
-                mPxTasks.Enqueue(Task)
+                SyncLock mPxTasks
+                    mPxTasks.Enqueue(Task)
+                End SyncLock
             End If
         End Sub
         ''' <summary>
@@ -404,8 +412,11 @@ Namespace Px
                         'and if it takes more than one cycle, nothing is done here
                         If mPxTasks.Count > 0 Then
                             ' The dequeued task stays current on later passes, so an inventory
-                            ' task runs again on each pass until another task replaces it.
-                            mCurrentTask = mPxTasks.Dequeue
+                            ' task runs again on each pass until another task replaces it. Only
+                            ' this thread dequeues; callers enqueue under the same lock.
+                            SyncLock mPxTasks
+                                mCurrentTask = mPxTasks.Dequeue
+                            End SyncLock
                             'update that a new task has started
                             RaiseEvent StatusChange(Me, mCurrentTask.Task)
                         End If
@@ -445,28 +456,30 @@ Namespace Px
                              ReaderTask.AutoScanning
                         End Select
                         'process request to scan if needed
-                        If mAutoScanning Then
-                            If mCurrentTask.Task <> ReaderTask.AutoScanning Then
-                                mTask.Task = ReaderTask.AutoScanning
-                                mPxTasks.Enqueue(mTask)
+                        SyncLock mPxTasks
+                            If mAutoScanning Then
+                                If mCurrentTask.Task <> ReaderTask.AutoScanning Then
+                                    mTask.Task = ReaderTask.AutoScanning
+                                    mPxTasks.Enqueue(mTask)
+                                End If
+                            ElseIf mC270AutoScanning Then
+                                If mCurrentTask.Task <> ReaderTask.C270AutoInventory Then
+                                    mTask.Task = ReaderTask.C270AutoInventory
+                                    mPxTasks.Enqueue(mTask)
+                                End If
+                            ElseIf mISOAutoScanning Then
+                                If mCurrentTask.Task <> ReaderTask.ISOAutoInventory Then
+                                    mTask.Task = ReaderTask.ISOAutoInventory
+                                    mPxTasks.Enqueue(mTask)
+                                End If
+                            Else
+                                'set it back to an idle task
+                                If mCurrentTask.Task <> ReaderTask.Idle Then
+                                    mTask.Task = ReaderTask.Idle
+                                    mPxTasks.Enqueue(mTask)
+                                End If
                             End If
-                        ElseIf mC270AutoScanning Then
-                            If mCurrentTask.Task <> ReaderTask.C270AutoInventory Then
-                                mTask.Task = ReaderTask.C270AutoInventory
-                                mPxTasks.Enqueue(mTask)
-                            End If
-                        ElseIf mISOAutoScanning Then
-                            If mCurrentTask.Task <> ReaderTask.ISOAutoInventory Then
-                                mTask.Task = ReaderTask.ISOAutoInventory
-                                mPxTasks.Enqueue(mTask)
-                            End If
-                        Else
-                            'set it back to an idle task
-                            If mCurrentTask.Task <> ReaderTask.Idle Then
-                                mTask.Task = ReaderTask.Idle
-                                mPxTasks.Enqueue(mTask)
-                            End If
-                        End If
+                        End SyncLock
 
                     End If
 
@@ -492,8 +505,9 @@ Namespace Px
         End Sub
 
         ''' <summary>
-        ''' Connects at a fixed 38400 baud on mComPort. RF is switched on only after reader info
-        ''' succeeds. The link counts as up only if both steps succeed.
+        ''' Connects at a fixed 38400 baud on mComPort, or to mIPAddress and mIPPort when there is no
+        ''' serial port. RF is switched on only after reader info succeeds. The link counts as up
+        ''' only if both steps succeed.
         ''' </summary>
         Private Sub P101InitEntry()
             Dim Output(0 To 7) As Boolean
@@ -501,7 +515,7 @@ Namespace Px
             Dim Result As Boolean = False
 
             'connect to the reader and turn on RF
-            mP101.Connect(mComPort, 38400)
+            If mComPort Is Nothing Then mP101.ConnectEthernet(mIPAddress, mIPPort) Else mP101.Connect(mComPort, 38400)
             Result = mP101.UpdateReaderInfo
             If Result = True Then
                 RaiseEvent ReaderInformationChange(Me, mP101.ReaderIdentification & " : " & mP101.FirmWareVersion)

@@ -77,10 +77,10 @@ Namespace Px
             mFirstRead = DateTime.Now
             mLastRead = DateTime.Now
 
+            ' The tag keeps its own copy, so the caller may reuse its buffer.
             ReDim mUID(0 To tagID.Length - 1)
             Array.Copy(tagID, 0, mUID, 0, tagID.Length)
 
-            mUID = tagID
             mTagType = protocol
 
         End Sub

@@ -828,7 +828,8 @@ Public Class S002Comm
                 End If
 
             Else
-                Success = True
+                ' No reply item, or more than one: there is no single ISO response.
+                Success = False
             End If
 
         End If
@@ -2074,6 +2075,11 @@ Public Class S002Comm
             Throw New InvalidOperationException("Reader is Not Connected")
         End If
 
+        ' [time slots to refresh][action]
+        Dim Data As New ByteWriter(False)
+        Data.Write(TimeSlotsToRefresh)
+        Data.Write(CType(RefreshAction, Byte))
+        Command.SetData(Data.Data)
 
         If TxCmdRxRsp(Command, SRADResponse) Then
 

@@ -401,6 +401,7 @@ Namespace S002
 
       Catch ex As Exception
         Result = False
+        S002.Disconnect()
       End Try
 
       Return Result
@@ -437,6 +438,7 @@ Namespace S002
 
       Catch ex As Exception
         Result = False
+        If SerCon IsNot Nothing Then SerCon.Disconnect()
       End Try
 
       If Result Then
@@ -465,6 +467,7 @@ Namespace S002
 
         Catch ex As Exception
           Result = False
+          S002.Disconnect()
         End Try
 
       End If

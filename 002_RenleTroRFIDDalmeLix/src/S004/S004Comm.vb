@@ -261,9 +261,8 @@ Public Class S004Comm
 
         'only get one response
         If TxCmdRxRsp(ISOExec, rsp) Then
-            ' Only a single data record is parsed. With no record, or with more than one, the
-            ' method still returns True but leaves Response unassigned, so a caller that starts
-            ' with Nothing still has Nothing.
+            ' Only a single data record is parsed. With no record, or with more than one, Response
+            ' is left unassigned, and only a command sent without WaitReply succeeds.
             If Not rsp.Data Is Nothing AndAlso rsp.Data.Count = 1 Then
 
                 'strip the error byte off the front (data)
@@ -288,7 +287,7 @@ Public Class S004Comm
 
             Else
                 'if we emit an iso command w/ no response then they will be nothing in data...
-                ISOCmdExec = True
+                ISOCmdExec = (CommandFlags And S004ISO15693CommandFlags.WaitReply) = 0
             End If
 
         End If
@@ -736,8 +735,7 @@ Public Class S004Comm
 
         ISOWriteSingleBlock = False
         Dim ISOCmd As New ISO15693.ISO15693Command(ISO15693.RequestFlags.AddressFlag Or _
-                                                   ISO15693.RequestFlags.HighDataRate Or _
-                                                   ISO15693.RequestFlags.UID, _
+                                                   ISO15693.RequestFlags.HighDataRate, _
                                                        ISO15693.CommandId.WriteSingleBlock)
         Dim rsp As ISO15693.ISO15693Response = Nothing
 
@@ -1327,9 +1325,9 @@ Public Class S004Comm
             End If
 
         Catch ex As Exception
-            ' Exceptions from sending or parsing end here. The method returns False and mError is
-            ' not set on this path, so it keeps whatever value it had when the exception was
-            ' raised.
+            ' Exceptions from sending or parsing end here. The method returns False with mError
+            ' set as for a failed send.
+            mError = 2 'port write error
             System.Diagnostics.Debug.WriteLine("S00x: Exception in TxCmdRxRsp: " & ex.Message)
         End Try
         Return ReturnValue
