@@ -1,7 +1,7 @@
 -- The handheld's database (SQL Server Compact, My.Settings.CE_DB_Location): the two tables that
 -- frmSynchHandHeld empties and refills from the desktop database before it copies the file to the
 -- handheld. The program does not create this file; it must exist with these tables.
--- Every value is written as quoted text, so every column is text.
+-- The tag association goes in as quoted text; the tools' values as typed parameters.
 -- On this machine the file is SQLite (the SqlServerCe stand-in): sqlite3 <file> < handheld.sql
 
 CREATE TABLE TagAssoc (
@@ -17,15 +17,15 @@ CREATE TABLE Tools (
     CatID                nvarchar(50),
     MFRName              nvarchar(50),
     MFRPart              nvarchar(50),
-    LastCalDate          nvarchar(50),
-    CalDueDate           nvarchar(50),
-    InServiceDate        nvarchar(50),
-    OutServiceDate       nvarchar(50),
+    LastCalDate          datetime,
+    CalDueDate           datetime,
+    InServiceDate        datetime,
+    OutServiceDate       datetime,
     MaxComRating         nvarchar(50),
     MaxComCategory       nvarchar(50),
     SAMM_ID              nvarchar(50),
     SAMM_Status          nvarchar(50),
     ShelfLife            nvarchar(50),
-    RecordLastUpdated    nvarchar(50),
-    ToolRemoved          nvarchar(10)
+    RecordLastUpdated    datetime,
+    ToolRemoved          bit
 );

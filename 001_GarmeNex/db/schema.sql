@@ -66,7 +66,7 @@ CREATE TABLE Tools (
     Quantity             int          NOT NULL DEFAULT 1,     -- NULL breaks ToolRecord
     Inspected            smallint     NOT NULL DEFAULT 0,
     Lanyard              smallint     NOT NULL DEFAULT 0,
-    LastActivityDateTime timestamp    NOT NULL DEFAULT CURRENT_TIMESTAMP, -- NULL breaks ToolRecord
+    LastActivityDateTime timestamp    NOT NULL DEFAULT CURRENT_TIMESTAMP,
     -- catalogue columns, read by ToolRecord when present and by frmSynchHandHeld by name
     UTCNumber            citext       NULL,
     CatID                citext       NULL,
@@ -82,7 +82,7 @@ CREATE TABLE Tools (
     SAMM_Status          citext       NULL,
     ShelfLife            citext       NULL,
     RecordLastUpdated    timestamp    NULL,
-    ToolRemoved          boolean      NOT NULL DEFAULT false  -- never written; read as text by frmSynchHandHeld
+    ToolRemoved          boolean      NOT NULL DEFAULT false  -- never written; copied by frmSynchHandHeld
 );
 CREATE INDEX IX_Tools_TagID ON Tools (TagID);
 CREATE INDEX IX_Tools_Zone ON Tools (CurrentZone, CurrentWorkGroup, Status);

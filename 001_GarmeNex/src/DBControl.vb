@@ -417,6 +417,8 @@ Public Class DBControl
                     ' Fix drops the seconds of each visit before summing. Two stays of 10 min 40 s
                     ' add up to 20, not 21.
                     nMinInZone = nMinInZone + CInt(Fix(dDiff.TotalMinutes))
+                    ' A visit counts once: the rows after its out need a new in.
+                    dTimeIn = Nothing
                 End If
                 ' The work group reported is the one on the last row in time order.
                 sWG = DR("WorkGroup").ToString
@@ -436,12 +438,16 @@ Public Class DBControl
         Dim dDiff As New TimeSpan
         Dim dTimeIn As New DateTime
         Dim dTimeOut As New DateTime
+        Dim sUserID As String = ""
         sQ = ""
         Try
-            sQ = "Select * from UserActivity Where WorkGroup = " & StringToInsertValue(WorkGroup, 50, True)
-            oDS = DA.ExecuteQuery(sQ)
+            ' The zone's rows, each worker's in time order, so that every in pairs with that
+            ' worker's own out.
+            sQ = "Select * from UserActivity Where WorkGroup = " & StringToInsertValue(WorkGroup, 50, True) & " AND Zone = @p0 Order By UserID, TimeStamp"
+            oDS = DA.ExecuteQuery(sQ, Zone)
 
             For Each DR As DataRow In oDS.Tables(0).Rows
+                If DR("UserID").ToString <> sUserID Then dTimeIn = Nothing : sUserID = DR("UserID").ToString
                 If DR("ActionCode").ToString = "I" Then
                     dTimeIn = DR("TimeStamp").ToString
                     dTimeOut = New DateTime
@@ -451,6 +457,7 @@ Public Class DBControl
                 If dTimeIn <> Nothing And dTimeOut <> Nothing Then
                     dDiff = dTimeOut.Subtract(dTimeIn)
                     nMinInZone = nMinInZone + CInt(Fix(dDiff.TotalMinutes))
+                    dTimeIn = Nothing
                 End If
             Next
             Return nMinInZone
@@ -766,8 +773,8 @@ Finish:
         End Try
     End Function
     ''' <summary>
-    ''' Only the first row for the tool is checked, case-insensitively. An unknown ToolID returns
-    ''' False.
+    ''' Only the first row for the tool is checked, case-insensitively, and its zone is handed back
+    ''' in CurrentZone. An unknown ToolID returns False.
     ''' </summary>
     Public Function IsToolCheckedInToZone(ByVal ToolID As String, ByRef CurrentZone As String) As Boolean
         Dim sQ As String = ""
@@ -775,6 +782,7 @@ Finish:
             sQ = "Select * from Tools Where ToolID = '" & EscapeSql(ToolID) & "'"
             oDS = DA.ExecuteQuery(sQ)
             For Each DR As DataRow In oDS.Tables(0).Rows
+                CurrentZone = DR("CurrentZone").ToString
                 If DR("Status").ToString.ToUpper = "CHECKEDIN" Then
                     Return True
                 Else
@@ -887,8 +895,9 @@ Finish:
         Dim NewTR As ToolRecord
 
         Try
-            sQ = "Select * from Tools Where Status = 'CheckedIn'"
-            oDS = DA.ExecuteQuery(sQ)
+            ' Tools active since BeginDate, as GetAllTools counts them.
+            sQ = "Select * from Tools Where Status = 'CheckedIn' AND LastActivityDateTime >= @p0"
+            oDS = DA.ExecuteQuery(sQ, CDate(BeginDate))
             If Not oDS Is Nothing Then TRL = New List(Of ToolRecord)
             For Each dr As DataRow In oDS.Tables(0).Rows
                 NewTR = New ToolRecord(dr)
@@ -1059,8 +1068,9 @@ Finish:
             ' SQL Server writes the backup on its own host, so the disk target must be a file path
             ' the server can reach. The database name is taken from the settings as it stands.
             sQ = "BackUp Database " & My.Settings.DBName & " To disk = '" & EscapeSql(BackUpDir) & "'"
+            ' A statement that changes no rows, as BACKUP, reports -1; a failed backup throws.
             nRetVal = DA.ExecuteNonQuery(sQ)
-            Return nRetVal = 1
+            Return nRetVal = -1
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Exc, "Globals: Exception in DBManager.gethistory: {0}", ex.Message)
             Throw New Exception("Error in " + New System.Diagnostics.StackFrame().GetMethod().Name + "().", ex)

@@ -65,8 +65,8 @@ Public Class ToolRecord
     ''' </summary>
     Public Sub New(MVT As Newton.ToolObject)
         Try
-            CurrentWorkGroup = CurrentWorkGroup
-            CurrentZone = CurrentZone
+            CurrentWorkGroup = Globals.CurrentWorkGroup
+            CurrentZone = Globals.CurrentZone
             Description = "Object Identified via Machine Vision"
             TagID = "MV_" & MVT.toolID.ToString
             ToolId = TagID
@@ -103,7 +103,7 @@ Public Class ToolRecord
                 ElseIf tmpstr = "QUANTITY" Then
                     Quantity = CInt(oDR(dc.ColumnName).ToString & "")
                 ElseIf tmpstr = "LASTACTIVITYDATETIME" Then
-                    If IsDate(CDate(oDR(dc.ColumnName).ToString)) Then
+                    If IsDate(oDR(dc.ColumnName).ToString) Then
                         LastSeenDateTime = CDate(oDR(dc.ColumnName).ToString & "")
                     Else
                         ' 1 Jan 1900 stands for "no date" in the date fields read from the
@@ -153,17 +153,17 @@ Public Class ToolRecord
                     If oDR(dc.ColumnName).ToString = "" Then
                         LastCalDate = "01/01/1900"
                     Else
-                        If IsDate(CDate(oDR(dc.ColumnName).ToString)) Then
+                        If IsDate(oDR(dc.ColumnName).ToString) Then
                             LastCalDate = CDate(oDR(dc.ColumnName).ToString & "")
                         Else
-                            LastSeenDateTime = "01/01/1900"
+                            LastCalDate = "01/01/1900"
                         End If
                     End If
                 ElseIf tmpstr = "NEXTCALDATE" Then
                     If oDR(dc.ColumnName).ToString = "" Then
                         CalDueDate = "01/01/1900"
                     Else
-                        If IsDate(CDate(oDR(dc.ColumnName).ToString)) Then
+                        If IsDate(oDR(dc.ColumnName).ToString) Then
                             CalDueDate = CDate(oDR(dc.ColumnName).ToString & "")
                         Else
                             CalDueDate = "01/01/1900"
@@ -173,7 +173,7 @@ Public Class ToolRecord
                     If oDR(dc.ColumnName).ToString = "" Then
                         InServiceDate = "01/01/1900"
                     Else
-                        If IsDate(CDate(oDR(dc.ColumnName).ToString)) Then
+                        If IsDate(oDR(dc.ColumnName).ToString) Then
                             InServiceDate = CDate(oDR(dc.ColumnName).ToString & "")
                         Else
                             InServiceDate = "01/01/1900"
@@ -183,7 +183,7 @@ Public Class ToolRecord
                     If oDR(dc.ColumnName).ToString = "" Then
                         OutServiceDate = "01/01/1900"
                     Else
-                        If IsDate(CDate(oDR(dc.ColumnName).ToString)) Then
+                        If IsDate(oDR(dc.ColumnName).ToString) Then
                             OutServiceDate = CDate(oDR(dc.ColumnName).ToString & "")
                         Else
                             OutServiceDate = "01/01/1900"
@@ -243,7 +243,7 @@ Public Class ToolRecord
 
     ''' <summary>
     ''' XmlIgnore keeps the image out of XML serialization. Each Get decodes a new Image from
-    ''' PhotoBytes.
+    ''' PhotoBytes, which Set fills with the image as PNG.
     ''' </summary>
     <System.Xml.Serialization.XmlIgnore>
     Public Property PhotoImage As Image
@@ -267,12 +267,19 @@ Public Class ToolRecord
         End Get
         Set(value As Image)
             _PhotoIMage = value
+            PhotoBytes = Nothing
+            If value IsNot Nothing Then
+                Using imgstream As New MemoryStream
+                    value.Save(imgstream, Imaging.ImageFormat.Png)
+                    PhotoBytes = imgstream.ToArray()
+                End Using
+            End If
         End Set
     End Property
 
     Public ReadOnly Property Items() As String()
         Get
-            Items = New String() {ToolId, Description, SerialNumber, CatID & MFRName, MFRPart, LastCalDate.ToShortDateString.ToString & CalDueDate.ToShortDateString, InServiceDate.ToShortDateString & OutServiceDate.ToShortDateString, MaxComRating, MaxComCategory & SAMMId, SAMMStatus, ShelfLife, UTCNumber}
+            Items = New String() {ToolId, Description, SerialNumber, CatID, MFRName, MFRPart, LastCalDate.ToShortDateString.ToString, CalDueDate.ToShortDateString, InServiceDate.ToShortDateString, OutServiceDate.ToShortDateString, MaxComRating, MaxComCategory, SAMMId, SAMMStatus, ShelfLife, UTCNumber}
         End Get
     End Property
 

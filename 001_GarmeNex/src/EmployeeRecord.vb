@@ -48,7 +48,7 @@ Public Class EmployeeRecord
         Me.TagID = TagID
     End Sub
     ''' <summary>
-    ''' The photo is serialized only through BadgePhotoBytes.
+    ''' The photo is serialized only through BadgePhotoBytes, which Set fills with the image as PNG.
     ''' </summary>
     <Xml.Serialization.XmlIgnore()> _
     Public Property BadgePhotoImage() As Image
@@ -72,6 +72,13 @@ Public Class EmployeeRecord
         End Get
         Set(ByVal value As Image)
             _BadgePhotoImage = value
+            Me.BadgePhotoBytes = Nothing
+            If value IsNot Nothing Then
+                Using MemStream As New IO.MemoryStream
+                    value.Save(MemStream, Imaging.ImageFormat.Png)
+                    Me.BadgePhotoBytes = MemStream.ToArray()
+                End Using
+            End If
         End Set
     End Property
 

@@ -125,9 +125,10 @@ Public Class HttpClass
             ContentType = "application/x-www-form-urlencoded"
         End If
 
+        ' The length counts the bytes that the writer below sends, in UTF-8.
         If ContentType <> "" Then
             lxRequest.ContentType = ContentType
-            lxRequest.ContentLength = PostData.Length
+            lxRequest.ContentLength = System.Text.Encoding.UTF8.GetByteCount(PostData)
         End If
 
         ' Closing the writer closes the request stream, which must happen before GetResponse is

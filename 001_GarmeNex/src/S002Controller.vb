@@ -226,14 +226,19 @@ Public Class S002Controller
 #End Region
 
     ''' <summary>
-    ''' Each step runs only if the previous one succeeded. mIsConnected becomes True only when
-    ''' reader info, RF and tag type all succeed.
+    ''' Each step runs only if the previous one succeeded. A reader that is not (or no longer)
+    ''' connected is connected first, through the USB connection or else the COM port given.
+    ''' mIsConnected becomes True only when reader info, RF and tag type all succeed.
     ''' </summary>
     Private Sub S00xInitEntry()
         Dim status As Boolean = False
         Dim diArray(7) As Boolean
         Dim doArray(7) As Boolean
 
+        If Not mS002.IsConnected Then
+            mS002.Disconnect()
+            If mUSBConn IsNot Nothing Then mS002.Connect(mUSBConn) Else mS002.Connect(mComPort)
+        End If
         status = mS002.UpdateReaderInfo
 
         If status Then

@@ -16,9 +16,9 @@ Class VideoHelper
 
         If saveFileDialog1.ShowDialog() = DialogResult.OK Then
             Dim fileName As String = saveFileDialog1.FileName
-            Dim fs As New FileStream(fileName, FileMode.Create)
-            image.Save(fs, System.Drawing.Imaging.ImageFormat.Jpeg)
-            fs.Close()
+            Using fs As New FileStream(fileName, FileMode.Create)
+                image.Save(fs, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
         End If
     End Sub
 
@@ -28,11 +28,11 @@ Class VideoHelper
     Public Shared Sub SaveImageCapture(ByVal Image As System.Drawing.Image, ByVal FilePath As String)
 
         Try
-            Dim fs As New FileStream(FilePath, FileMode.Create)
-            Image.Save(fs, System.Drawing.Imaging.ImageFormat.Jpeg)
-            fs.Close()
+            Using fs As New FileStream(FilePath, FileMode.Create)
+                Image.Save(fs, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
         Catch ex As Exception
-            Throw New Exception("Error saving image file:  " & FilePath, ex.InnerException)
+            Throw New Exception("Error saving image file:  " & FilePath, ex)
         End Try
     End Sub
 End Class

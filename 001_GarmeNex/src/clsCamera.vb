@@ -165,7 +165,10 @@ Public Class clsCamera
         'which freaks out some devices.
         regKey = Registry.ClassesRoot.OpenSubKey( _
           "CLSID\{D2923B86-15F1-46FF-A19A-DE825F919576}\SupportedExtension\.jpg")
+        ' Without the key no JPEG format can be told: no picture.
+        If regKey Is Nothing Then Exit Function
         imageFormat = regKey.GetValue("FormatGUID")
+        regKey.Close()
 
         'Time to go through all the constraints in all the formats 
         'supported until we find jpg.

@@ -6,7 +6,6 @@ Public Class frmLoadToolTable
     Private Sub frmLoadToolTable_Load(sender As Object, e As EventArgs) Handles Me.Load
         Me.Cursor = Cursors.WaitCursor
         Try
-            InitializeComponent()
             LoadAllTools()
 
         Catch ex As Exception
@@ -105,6 +104,8 @@ Public Class frmLoadToolTable
                             TRs.Add(tmpTool)
                         End If
                     Loop
+                    ' Closed before the file is renamed below.
+                    sr.Close()
 
                     ' write to the Tool table
                     LoadTable(TRs)

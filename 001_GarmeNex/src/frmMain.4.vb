@@ -259,6 +259,9 @@ Partial Public Class frmMain
             'Populate the list with all tools that are checked in (or for this work group)
             If Globals.CurrentWorkGroup = "All Work Groups" Then
                 LocalTools = Globals.DBMgr.GetAllCheckedInItems(My.Settings.BeginDate.ToShortDateString)
+                ' That query is not filtered by zone, so the zone's tools are kept here, as in the
+                ' main list.
+                If LocalTools IsNot Nothing Then LocalTools = LocalTools.FindAll(Function(Tool) Tool.CurrentZone = Globals.CurrentZone)
             Else
                 LocalTools = Globals.DBMgr.GetActivityInZone(Globals.CurrentWorkGroup, Globals.CurrentZone, My.Settings.BeginDate.ToShortDateString)
 
@@ -269,6 +272,8 @@ Partial Public Class frmMain
 
                 'Load the listview.  Items that the emp has already checked out are highlighted
                 For Each Tr As ToolRecord In LocalTools
+                    ' The placeholder that CreateListViewItem gives a record with no last user.
+                    If Tr.LastUser Is Nothing Then Tr.LastUser = New EmployeeRecord("UnKnown", "New Item", "New Item", "UnKnown")
                     If Tr.LastUser.EmployeeId = Globals.CurrentUserCheckingInOut.EmployeeId Then
                         AddRecordToCheckInOutListView(Tr, Color.Yellow, False)
                     End If
@@ -533,6 +538,7 @@ Partial Public Class frmMain
                             Globals.DBMgr.InsertActivityRecord(TR, "IN")
                             AddRecordToCheckInOutListView(TR, Color.White, False)
                             PopulateItemFields(TR)
+                            SysMgr.EnableRFIDReader()
 
                         Else
                             AddRecordToCheckInOutListView(TR, Color.White, True)
@@ -592,11 +598,13 @@ Partial Public Class frmMain
 
                                     'Ask for the quanity being checked out
                                     If LVT.Quantity > 1 Then
-                                        ' CInt throws on empty or non-numeric input, and the outer
-                                        ' Catch only logs it. Nothing limits the number entered: 5
-                                        ' checked in with 2 out leaves 3, while 7 out of 5 gives
-                                        ' -2.
-                                        Quantity = CInt(InputBox("There were " & LVT.Quantity.ToString & " items checked in for this record.  Enter how many are being checked out", "Quantity Checked Out"))
+                                        ' A cancelled or empty entry, text, or more than are checked
+                                        ' in leaves the row as it was and the reader scanning: 5
+                                        ' checked in with 2 out leaves 3.
+                                        If Not Integer.TryParse(InputBox("There were " & LVT.Quantity.ToString & " items checked in for this record.  Enter how many are being checked out", "Quantity Checked Out"), Quantity) OrElse Quantity < 0 OrElse Quantity > LVT.Quantity Then
+                                            SysMgr.EnableRFIDReader()
+                                            Exit Sub
+                                        End If
                                         ' Quantity stores how many remain checked in, not how many
                                         ' left.
                                         TR.Quantity = LVT.Quantity - Quantity
@@ -652,8 +660,9 @@ Partial Public Class frmMain
                         tmrLastID.Enabled = True
                         Me.tsslMessage.Text = "This " & TR2.Description & " already exists"
                         ShowNotification("Already Exists", TR2.Description & " Already Exists", ToolTipIcon.Warning)
-                        ' An existing tool stops initialisation here. The reader was disabled
-                        ' above and is not re-enabled on this path.
+                        ' An existing tool is not initialised again; the reader goes on to the next
+                        ' tag.
+                        SysMgr.EnableRFIDReader()
                         Exit Sub
                     End If
 
@@ -681,8 +690,10 @@ Partial Public Class frmMain
                         'Now we reload the listview with the correct information
 
                         LoadWorkGroupRecords(Globals.CurrentWorkGroup)
-                        ' The state goes back to IDLE only when the tag belonged to a tool. Any
-                        ' other tag leaves decommission mode active.
+                        Globals.CurrentState = Globals.AppState.IDLE
+                    Else
+                        ' The cancel dialog is closed and the reader off: a tag of no tool ends
+                        ' decommission mode as well.
                         Globals.CurrentState = Globals.AppState.IDLE
                     End If
 

@@ -454,6 +454,7 @@ Partial Public Class frmMain
 
                 TR.LastUser = CurrentUserCheckingInOut
                 TR.ToolId = txtToolID.Text
+                TR.Description = txtDescription.Text
                 TR.CurrentZone = CurrentZone
                 TR.CurrentWorkGroup = CurrentWorkGroup
                 TR.Remarks = txtRemarks.Text

@@ -183,13 +183,14 @@ Partial Public Class frmMain
                 Dim answer As Integer
 
                 ' The reader is off while the InputBox waits. A blank, cancelled or non-numeric
-                ' entry makes CInt throw, the Catch shows the error, and the quantity stays as it
-                ' was.
+                ' entry makes CInt throw, as more than are checked in does; the Catch shows the
+                ' error and turns the reader on again, and the quantity stays as it was.
                 Me.SysMgr.DisableRFIDReader()
                 answer = CInt(InputBox("There were " & ToolToCheckOut.Quantity.ToString & " items checked in for this record.  Enter how many are being checked out", "Quantity Checked Out"))
+                If answer < 0 OrElse answer > ToolToCheckOut.Quantity Then Throw New Exception("There were only " & ToolToCheckOut.Quantity.ToString & " items checked in")
 
-                ' The entry is subtracted with no range check. With 5 checked in and 2 entered,
-                ' the record and the column at SubItems(2) show 3.
+                ' With 5 checked in and 2 entered, the record and the column at SubItems(2) show
+                ' 3.
                 ToolToCheckOut.Quantity = ToolToCheckOut.Quantity - answer
                 Me.lvCheckInOut.SelectedItems(0).Tag = ToolToCheckOut
                 Me.lvCheckInOut.SelectedItems(0).SubItems(2).Text = ToolToCheckOut.Quantity.ToString
@@ -206,6 +207,7 @@ Partial Public Class frmMain
             Me.lvCheckInOut.SelectedItems(0).BackColor = Color.LightGreen
         Catch ex As Exception
             MsgBox("Error during manual checkout:  " & ex.Message)
+            Me.SysMgr.EnableRFIDReader()
         End Try
     End Sub
 
@@ -541,6 +543,8 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub lstRemarks_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstRemarks.SelectedIndexChanged
+        ' Refilling the list clears its selection, which is no pick.
+        If Me.lstRemarks.SelectedItems.Count = 0 Then Exit Sub
         Me.txtRemarks.Text = Me.lstRemarks.SelectedItems(0).ToString()
         Me.lstRemarks.Visible = False
     End Sub
@@ -657,8 +661,10 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub NukeAllToolsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NukeAllToolsToolStripMenuItem.Click
-        ' Runs at once on the menu click; no prompt is shown.
-        DBMgr.DeleteEverythingForTools()
+        ' Every tool goes, so only a Yes to the prompt deletes them.
+        If MsgBox("Are you sure you want to delete every tool and its photos?", MsgBoxStyle.YesNo, "Nuke All Tools") = MsgBoxResult.Yes Then
+            DBMgr.DeleteEverythingForTools()
+        End If
 
     End Sub
 

@@ -142,7 +142,7 @@ Partial Public Class frmMain
                                     End If
 
                                 End If
-                                picUserPhoto.Image = Globals.CurrentUserCheckingInOut.BadgePhotoImage
+                                If Globals.CurrentUserCheckingInOut IsNot Nothing Then picUserPhoto.Image = Globals.CurrentUserCheckingInOut.BadgePhotoImage
                                 WaitForBadge.Close()
 
                             End If
@@ -204,7 +204,8 @@ Partial Public Class frmMain
             If AppUser Then
 
 
-                If NewBadge Is Nothing Then
+                ' A badge with no name signs nobody in, as no badge does.
+                If NewBadge Is Nothing OrElse (NewBadge.FirstName = "" And NewBadge.LastName = "") Then
 
                     Globals.IsReadOnly = True
 

@@ -47,12 +47,13 @@ Partial Public Class frmMain
                 ' found a VS bug that crashes VS.  If there is a bad MSG to log .. it crashes when you try to show it.
                 AppLogger.LogMsgUncond(LogLevel.Info, "Starting to Serialize tools to XML", My.Application.Info.DirectoryPath & "\FMEXMLTOOLS.xml")
                 Try
-                    ' A serialization failure is only logged; the flow still goes on to the device
-                    ' check and the copy.
+                    ' A serialization failure is logged and ends the sync with its message; nothing
+                    ' is copied to the device.
                     SER.Serialize(wr, ToolListNoTagID)
                     wr.Close()
                 Catch ex As Exception
                     AppLogger.LogMsg(LogLevel.Err, getFullErrorMessage(ex))
+                    Throw
                 End Try
                 ' at this point we have our XML file to send to the HH 
                 mAsyncManager = ActiveSyncManager.GetInstance
@@ -80,6 +81,8 @@ Partial Public Class frmMain
             MsgBox("There was an error serializing the tool record objects " & ControlChars.NewLine & getFullErrorMessage(Ex))
             AppLogger.LogMsgUncond(LogLevel.Err, "Error encountered:  {0}", getFullErrorMessage(Ex))
         Finally
+            ' Closed on every path, so the file is not left open.
+            wr.Close()
             wr = Nothing
         End Try
 
@@ -235,7 +238,7 @@ Partial Public Class frmMain
                 ' A row whose LastUser is Nothing throws here, and the Catch below stops the whole
                 ' report with a message box.
                 tr &= "<TR><td> " & HtmlText(item.Description) & "</td><td> " & HtmlText(item.ToolId) & "</td><td> " & HtmlText(item.TagID) & _
-                   "</td><td> " & HtmlText(item.SerialNumber) & "</td><td> " & HtmlText(item.LastUser.FirstName) & " " & HtmlText(item.LastUser.LastName) & _
+                   "</td><td> " & item.LastSeenDateTime & "</td><td> " & HtmlText(item.LastUser.FirstName) & " " & HtmlText(item.LastUser.LastName) & _
                     "</td><td> " & HtmlText(item.Remarks) & "</td></tr>"
 
             Next
@@ -360,7 +363,7 @@ Partial Public Class frmMain
             heading &= "<body><h1><b>FENROZA Zone History </h1><p> " & HtmlText(Globals.CurrentZone) & _
                                                     "</b></p><p><b>Date:  " & Now.ToLongDateString & _
                                                    "</b></p><table Class = stat>  <td><b> Item Description </td> <td><b> Zone </td> " & _
-                                                   "<td><b> WorkGroup </td> <td><b> Date </b></td> <td><b> Remarks </td> </tr>"
+                                                   "<td><b> WorkGroup </td> <td><b> Date </b></td> <td><b> Remarks </td> <td><b> Employee </td> </tr>"
 
             For Each act In ExceptionLog
                 If act.Quantity < 1 Then act.Quantity = 1

@@ -160,7 +160,8 @@ Partial Public Class frmMain
     ''' lvTemplate.
     ''' </summary>
     Private Sub ShowToolPicOnMainTemplate(ByVal Sender As Object, ByVal e As System.EventArgs)
-        Dim thisLV As ListView = Sender
+        ' A click on the tab page around the list has no list under it.
+        Dim thisLV As ListView = TryCast(Sender, ListView)
         Dim MyPoint As New Point
         MyPoint = lvTemplate.PointToClient(Control.MousePosition)
         Dim entry As System.Windows.Forms.ListViewItem

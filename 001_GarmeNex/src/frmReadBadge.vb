@@ -9,7 +9,8 @@ Public Class frmReadBadge
 
     ''' <summary>
     ''' Creates the shared DBMgr only if the connection test passes. If setup is chosen, the load
-    ''' runs again so the new settings are retested. Answering No leaves DBMgr as Nothing.
+    ''' runs again so the new settings are retested, also after DBMgr failed to be created.
+    ''' Answering No leaves DBMgr as Nothing.
     ''' </summary>
     Private Sub frmReadBadge_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim Success As Boolean = False
@@ -30,6 +31,7 @@ Public Class frmReadBadge
             If MsgBox("There was an error reaching the database, would you like to go into setup to correct the problem?", MsgBoxStyle.YesNo, "Database Error") = MsgBoxResult.Yes Then
                 Dim frmSetup As New frmSetup
                 frmSetup.ShowDialog()
+                frmReadBadge_Load(sender, e)
             End If
         End Try
 
@@ -106,9 +108,9 @@ Public Class frmReadBadge
     End Sub
 
     Private Sub txtBadgeNumber_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtBadgeNumber.TextChanged
-        ' Reaching exactly nine characters submits without Enter. A longer badge number needs
-        ' Enter or OK.
-        If Me.txtBadgeNumber.Text.Length = 9 Then
+        ' Reaching exactly nine characters submits without Enter when they are a known badge, so a
+        ' longer badge number can still be typed; it needs Enter or OK, as an unknown one does.
+        If Me.txtBadgeNumber.Text.Length = 9 AndAlso DBMgr IsNot Nothing AndAlso DBMgr.LookupEmployeeById(GenerateMD5Hash(Me.txtBadgeNumber.Text), New EmployeeRecord, False) Then
             btnOK_Click(Nothing, Nothing)
         End If
     End Sub

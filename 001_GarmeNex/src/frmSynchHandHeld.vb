@@ -13,7 +13,6 @@ Public Class frmSynchHandHeld
     Private Sub frmSynchHandHeld_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Cursor = Cursors.WaitCursor
         Try
-            InitializeComponent()
             SynchHandHeld()
         Catch ex As Exception
             MsgBox("Error loading tables:  " & ex.Message)
@@ -25,8 +24,7 @@ Public Class frmSynchHandHeld
 
     ''' <summary>
     ''' Doubles single quotes so a value can sit inside a quoted SQL literal, e.g. it's becomes
-    ''' it''s. DBNull values become empty strings, and every value, dates and numbers included, goes
-    ''' in as its ToString text.
+    ''' it''s. DBNull values become empty strings. The tag association's text columns go in this way.
     ''' </summary>
     Private Function SqlText(ByVal value As Object) As String
         Return value.ToString.Replace("'", "''")
@@ -67,7 +65,7 @@ Public Class frmSynchHandHeld
                 dsTags = DesktopDA.ExecuteQuery(Sql)
                 pbStatus.Value += 1
             Catch ex As Exception
-                Throw New Exception("Error getting Tag information", ex.InnerException)
+                Throw New Exception("Error getting Tag information", ex)
             End Try
 
             Try
@@ -75,7 +73,7 @@ Public Class frmSynchHandHeld
                 dsTools = DesktopDA.ExecuteQuery(Sql)
                 pbStatus.Value += 1
             Catch ex As Exception
-                Throw New Exception("Error getting Tool information", ex.InnerException)
+                Throw New Exception("Error getting Tool information", ex)
             End Try
 
             'Delete Mobile Tables
@@ -109,25 +107,28 @@ Public Class frmSynchHandHeld
                 pbStatus.Maximum = dsTools.Tables(0).Rows.Count
 
                 For Each row As DataRow In dsTools.Tables(0).Rows
-                    Sql = "Insert into Tools (ToolID, Description, SerialNumber, CatID, MFRName, MFRPart, LastCalDate, CalDueDate, InServiceDate, OutServiceDate, MaxComRating, MaxComCategory, SAMM_ID, SAMM_Status, ShelfLife, RecordLastUpdated, ToolRemoved) Values ('" & _
-                          SqlText(row("ToolID")) & "', '" & _
-                          SqlText(row("Description")) & "', '" & _
-                          SqlText(row("SerialNumber")) & "', '" & _
-                          SqlText(row("CatID")) & "', '" & _
-                          SqlText(row("MFRName")) & "', '" & _
-                          SqlText(row("MFRPart")) & "', '" & _
-                          SqlText(row("LastCalDate")) & "', '" & _
-                          SqlText(row("CalDueDate")) & "', '" & _
-                          SqlText(row("InServiceDAte")) & "', '" & _
-                          SqlText(row("OutServiceDAte")) & "', '" & _
-                          SqlText(row("MaxComRating")) & "', '" & _
-                          SqlText(row("MaxComCategory")) & "', '" & _
-                          SqlText(row("SAMM_ID")) & "', '" & _
-                          SqlText(row("Samm_Status")) & "', '" & _
-                          SqlText(row("ShelfLife")) & "', '" & _
-                          SqlText(row("REcordLastUpdated")) & "', '" & _
-                          SqlText(row("ToolRemoved")) & "')"
-                    iRecords = HandHeldDA.ExecuteNonQuery(Sql)
+                    ' The values go in as parameters, so an empty date is NULL and a date keeps
+                    ' its type.
+                    Sql = "Insert into Tools (ToolID, Description, SerialNumber, CatID, MFRName, MFRPart, LastCalDate, CalDueDate, InServiceDate, OutServiceDate, MaxComRating, MaxComCategory, SAMM_ID, SAMM_Status, ShelfLife, RecordLastUpdated, ToolRemoved) Values (" & _
+                          "@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13, @p14, @p15, @p16)"
+                    iRecords = HandHeldDA.ExecuteNonQuery(Sql, _
+                          row("ToolID"), _
+                          row("Description"), _
+                          row("SerialNumber"), _
+                          row("CatID"), _
+                          row("MFRName"), _
+                          row("MFRPart"), _
+                          row("LastCalDate"), _
+                          row("CalDueDate"), _
+                          row("InServiceDAte"), _
+                          row("OutServiceDAte"), _
+                          row("MaxComRating"), _
+                          row("MaxComCategory"), _
+                          row("SAMM_ID"), _
+                          row("Samm_Status"), _
+                          row("ShelfLife"), _
+                          row("REcordLastUpdated"), _
+                          row("ToolRemoved"))
                     pbStatus.Value += 1
                     ' Keeps the window repainting and the progress bar moving during a long insert
                     ' loop.
@@ -135,7 +136,7 @@ Public Class frmSynchHandHeld
                 Next
 
             Catch ex As Exception
-                Throw New Exception("Error Creating Mobile tables", ex.InnerException)
+                Throw New Exception("Error Creating Mobile tables", ex)
             End Try
 
             'Move mobile Database

@@ -98,6 +98,7 @@ Public Class frmViewLogs
                 If tn.Tag.ToString.Length > 8 Then
                     sr = New StreamReader(tn.Tag.ToString)
                     rtbLogs.Text = sr.ReadToEnd
+                    sr.Close()
                 End If
             End If
         Catch ex As Exception

@@ -119,10 +119,19 @@ Public Class JoinedPartsTests
             Assert.Equal({"Handheld device is now synchronized"}, ClickInSetup("btnSyncHandHeld"))
 
             Assert.Equal("Jack's wrench", Sql("System.Data.SqlServerCe.4.0", "Data Source=" & Sdf, "SELECT Description FROM Tools WHERE ToolID = @p0", Id))
+            ' The tool has no out-of-service date: none on the handheld either.
+            Assert.Equal(1L, Sql("System.Data.SqlServerCe.4.0", "Data Source=" & Sdf, "SELECT COUNT(*) FROM Tools WHERE ToolID = @p0 AND OutServiceDate IS NULL", Id))
             Assert.Equal(Id, Sql("System.Data.SqlServerCe.4.0", "Data Source=" & Sdf, "SELECT AssetID FROM TagAssoc WHERE TagID = @p0", Id))
             Assert.True(File.Exists(Path.Combine(HandHeld, "mobile.sdf")))
             Assert.False(File.Exists(Path.Combine(HandHeld, LogName)))
             Assert.Equal("scanned", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, LogName)))
+
+            ' The sync window builds its controls once, so its progress bar is the one shown.
+            Dim Sync As New frmSynchHandHeld
+            Dim Bars As Integer = 0
+            AddHandler Sync.FormClosing, Sub() Bars = ProgramHarness.Find(Of ProgressBar)(Sync).Count()
+            Assert.Equal({"Handheld device is now synchronized"}, Answering(Sub() Sync.Show()))
+            Assert.Equal(1, Bars)
         Finally
             Environment.SetEnvironmentVariable("GARMENEX_HANDHELD_DIR", Nothing)
             Settings.Reset()
@@ -147,6 +156,13 @@ Public Class JoinedPartsTests
             Assert.Equal(New Date(1800, 1, 1).ToShortDateString, Sql("SqlServerStandIn", PgConnection, "SELECT CalDueDate FROM CatID WHERE UTCNumber = @p0", Utc))
             ' The loaded file is kept as TOOLS.OLD.
             Assert.Equal({"TOOLS.OLD"}, Directory.GetFiles(Dir).Select(Function(F) Path.GetFileName(F)))
+
+            ' The loading window builds its controls once, so its progress bar is the one shown.
+            Dim Loader As New frmLoadToolTable
+            Dim Bars As Integer = 0
+            AddHandler Loader.FormClosing, Sub() Bars = ProgramHarness.Find(Of ProgressBar)(Loader).Count()
+            Assert.Empty(Answering(Sub() Loader.Show()))
+            Assert.Equal(1, Bars)
         Finally
             Settings.Reset()
             Sql("SqlServerStandIn", PgConnection, "DELETE FROM CatID WHERE UTCNumber = @p0", Utc)
@@ -169,6 +185,9 @@ Public Class JoinedPartsTests
             Dim Month As TreeNode = Tree.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(N) N.Text = Created.Year.ToString).Nodes.Cast(Of TreeNode).Single(Function(N) N.Text = Created.ToString("MMMM", Globalization.CultureInfo.InvariantCulture))
             Tree.SelectedNode = Month.Nodes.Cast(Of TreeNode).Single(Function(N) CStr(N.Tag).EndsWith(LogName))
             Assert.Equal("tool 7 seen", Find(Of RichTextBox)(Viewer, "rtbLogs").Text)
+            ' The viewer keeps no hold on the file it showed.
+            Using New FileStream(LogFile, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            End Using
             Viewer.Close()
         Finally
             File.Delete(LogFile)

@@ -184,10 +184,12 @@ Public Class ProgramAdminTests
             P.SeedTool("Saw", Status.CheckedIn, P.Uid(2))
             P.Start()
             P.Click("TagInitializationToolStripMenuItem")
-            P.Bring(P.Uid(2))
-            P.WaitFor(Function() P.Text("tsslMessage") = "This Saw already exists", "the tag read")
+            P.Present(P.Uid(2))
+            Assert.Equal("This Saw already exists", P.Text("tsslMessage"))
+            ' The reader goes on to the next tag, a new one, and stops there.
+            P.Present(P.Uid(3))
+            P.WaitFor(Function() Not P.Reader.AutoScanning, "the reader off")
             P.Pump(300)
-            Assert.False(P.Reader.AutoScanning)
             Assert.False(EASSet(P, P.Uid(2)))
         End Using
     End Sub
@@ -238,7 +240,7 @@ Public Class ProgramAdminTests
             P.Start()
 
             Dim Html As String = Report(P, "ItemsLeftInZoneToolStripMenuItem")
-            Assert.Contains("<TR><td> Bolts</td><td> " & P.Id & "Bolts</td><td> TAG-B</td>", Html)
+            Assert.Contains("<TR><td> Bolts</td><td> " & P.Id & "Bolts</td><td> TAG-B</td><td> " & DBMgr.LookUpToolByTagID("TAG-B").LastSeenDateTime & "</td>", Html)
             Assert.Contains(P.Id & " Tester", Html)
             Assert.DoesNotContain("Level", Html)
             Assert.EndsWith("<title:Consumed Items>", Html)
@@ -258,9 +260,11 @@ Public Class ProgramAdminTests
     Public Sub Job9_HistoryAndExceptionLogListTheActivity()
         Using P As New H(Db, False)
             Dim Tool As ToolRecord = P.SeedTool("Level", Status.CheckedIn)
-            Tool.LastSeenDateTime = Now
+            ' Last seen in the afternoon.
+            Tool.LastSeenDateTime = Today.AddHours(15.5)
             Tool.Remarks = "Policy Violation - " & P.Id
             Assert.True(DBMgr.InsertActivityRecord(Tool, "IN"))
+            Assert.Equal(Today.AddHours(15.5), Rows("SELECT DateIn FROM ActivityLog WHERE ToolID = @p0", P.Id & "Level")(0)(0))
             Tool.Remarks = "came out"
             Assert.True(DBMgr.InsertActivityRecord(Tool, "OUT"))
             P.Start()
@@ -316,6 +320,10 @@ Public Class ProgramAdminTests
             Assert.Equal(Today.AddDays(1), H.ProgramSettings()("BeginDate"))
             Assert.DoesNotContain("Level", Report(P, "AllItemsAllZonesMenuItem"))
             Assert.DoesNotContain("Level", Report(P, "ItemsCheckedInToolStripMenuItem"))
+            ' The main list of all work groups as well.
+            P.ShowTab(P.WorkGroup)
+            P.Click("btnViewAllWorkGroups")
+            Assert.Empty(P.Member(Of ListView)("lvTemplate").Items)
         End Using
     End Sub
 
@@ -383,6 +391,7 @@ Public Class ProgramAdminTests
                 Assert.StartsWith("PGDMP", File.ReadAllText(Path.Combine(Backup, "Bak_ToolTrac.BAK")))
                 Assert.Equal("photo", File.ReadAllText(Path.Combine(Backup, "p1.jpg")))
                 Assert.Equal(Backup & "\", H.ProgramSettings()("BackUpLocation"))
+                Assert.True(DBMgr.BackUpDatabase(Path.Combine(Backup, "Direct.BAK")))
             Finally
                 Directory.Delete(Photos, True)
                 Directory.Delete(Backup, True)
@@ -416,6 +425,10 @@ Public Class ProgramAdminTests
             Assert.True(DBMgr.InsertPhotoForTool(P.Id & "Level", "/tmp/" & P.Id & ".jpg"))
             P.Start()
             Assert.False(P.Member(Of ToolStripItem)("NukeAllToolsToolStripMenuItem").Available)
+            P.Reply("No")
+            Run(P, "NukeAllToolsToolStripMenuItem_Click")
+            Assert.Equal(1, Rows("SELECT * FROM Tools WHERE ToolID = @p0", P.Id & "Level").Count)
+            P.Reply("Yes")
             Run(P, "NukeAllToolsToolStripMenuItem_Click")
             Assert.Equal(0, Rows("SELECT * FROM Tools").Count + Rows("SELECT * FROM PhotoInfo").Count)
         End Using

@@ -95,6 +95,19 @@ Public Class ProgramJobsTests
             P.Reply(Nothing, P.Badge)
             P.Click("SignOutToolStripMenuItem1")
             Assert.Equal(1, Logins(P, "O"))
+
+            ' A badge number longer than nine characters, typed a key at a time.
+            Dim LongBadge As String = "5" & P.Badge
+            DBMgr.InsertEmployee(New EmployeeRecord(GenerateMD5Hash(LongBadge), "Long", P.Id, LongBadge))
+            P.Answer(Sub(F)
+                         Dim Box As TextBox = H.Find(Of TextBox)(F).First
+                         For Each Key As Char In LongBadge
+                             Box.Text &= Key
+                         Next
+                         H.Find(Of Button)(F).First(Function(B) B.Text = "OK").PerformClick()
+                     End Sub)
+            P.Click("SignInToolStripMenuItem1")
+            Assert.Equal(P.Id & " Long", Globals.CurrentUsers.Last.FullName)
         End Using
     End Sub
 
@@ -104,6 +117,7 @@ Public Class ProgramJobsTests
             P.Start()
             P.Answer(Sub(F)
                          H.Find(Of TextBox)(F).First.Text = "000000001"
+                         H.Find(Of Button)(F).First(Function(B) B.Text = "OK").PerformClick()
                          Assert.True(F.Visible)
                          H.Find(Of TextBox)(F).First.Text = ""
                          H.Find(Of Button)(F).First(Function(B) B.Text = "OK").PerformClick()
@@ -114,6 +128,19 @@ Public Class ProgramJobsTests
             Assert.True(Globals.IsReadOnly)
             Assert.False(Enabled(P, "btnCheckInTools"))
             Assert.Equal(0, Logins(P, "I"))
+        End Using
+
+        ' A badge with no name on it opens read-only as well, and signs nobody in.
+        Using P As New H(Db)
+            Dim Nameless As New EmployeeRecord(GenerateMD5Hash("N" & P.Id), "", "", "N" & P.Id)
+            DBMgr.InsertEmployee(Nameless)
+            P.Start()
+            P.Reply("OK", "N" & P.Id)
+            P.StartUpLogIn()
+            H.Query("DELETE FROM Employees WHERE EmployeeId = @p0", Nameless.EmployeeId)
+            Assert.True(Globals.IsReadOnly)
+            Assert.False(Enabled(P, "btnCheckInTools"))
+            Assert.Equal(0, H.Count("SELECT 1 FROM UserActivity WHERE UserID = @p0", Nameless.EmployeeId))
         End Using
     End Sub
 
@@ -173,6 +200,9 @@ Public Class ProgramJobsTests
             P.Invoke("lvTemplate_Click", List, EventArgs.Empty)
             Dim Photo As frmShowPhotoLarge = Application.OpenForms.OfType(Of frmShowPhotoLarge).Single
             P.WaitFor(Function() Photo.IsDisposed, "the photo to close")
+            ' A click on the tab page around the list shows no photo.
+            P.Invoke("tpTemplate_Click", Tabs.SelectedTab, EventArgs.Empty)
+            Assert.Empty(Application.OpenForms.OfType(Of frmShowPhotoLarge))
         End Using
     End Sub
 
@@ -188,8 +218,10 @@ Public Class ProgramJobsTests
             Assert.Equal(1, List.Items.Count)
             Assert.True(Enabled(P, "gbDetails"))
             P.Text("txtRemarks") = "oiled"
+            P.Text("txtDescription") = "Wrench 10mm"
             P.Click("btnSaveItem")
             Assert.Equal("oiled", List.Items(0).SubItems(7).Text)
+            Assert.Equal("Wrench 10mm", List.Items(0).SubItems(1).Text)
             ' An unknown tag: a new item, typed in and saved at once.
             P.Present(P.Uid(2))
             P.Text("txtToolID") = P.Id & "Hammer"
@@ -204,6 +236,7 @@ Public Class ProgramJobsTests
             Assert.Equal(2, H.Count("SELECT 1 FROM Tools WHERE ToolID LIKE @p0 AND Status = 'CheckedIn' AND CurrentZone = @p1 AND CurrentWorkGroup = @p2", P.Id & "%", P.Zone, P.WorkGroup))
             Assert.Equal(2, H.Count("SELECT 1 FROM ActivityLog WHERE ToolID LIKE @p0 AND ActionCode = 'I' AND Zone = @p1", P.Id & "%", P.Zone))
             Assert.Equal("oiled", H.Query("SELECT Remarks FROM ActivityLog WHERE ToolID = @p0", P.Id & "Wrench").Rows(0)(0))
+            Assert.Equal("Wrench 10mm", H.Query("SELECT Description FROM Tools WHERE ToolID = @p0", P.Id & "Wrench").Rows(0)(0))
             Assert.Equal(2, Logins(P, "I"))
             Assert.Equal(2, P.Member(Of ListView)("lvTemplate").Items.Count)
             Assert.True(Enabled(P, "btnCheckInTools"))
@@ -252,6 +285,10 @@ Public Class ProgramJobsTests
             Remarks.SelectedItem = P.Id & " frayed"
             Assert.Equal(P.Id & " frayed", P.Text("txtRemarks"))
             Assert.False(Remarks.Visible)
+            P.Click("btnSelectRemark")
+            Assert.True(Remarks.Visible)
+            Remarks.SelectedItem = P.Id & " frayed"
+            Assert.False(Remarks.Visible)
             P.Reply("Yes")
             P.Click("btnSaveItem")
             Assert.StartsWith("Not RFID Enabled:", P.Dialogs.Last)
@@ -280,7 +317,7 @@ Public Class ProgramJobsTests
     End Sub
 
     <Fact>
-    Public Sub CheckIn_ToolAlreadyInIsAPolicyViolation_BadgeTagRefused_RestartReader()
+    Public Sub CheckIn_ToolAlreadyInIsAPolicyViolation_BadgeTagRefused_LostReaderComesBack()
         Using P As New H(Db)
             P.SeedTool("Drill", Status.CheckedIn, P.Uid(1))
             DBMgr.InsertEmployee(New EmployeeRecord(GenerateMD5Hash(P.Uid(2)), "Rfid", P.Id, P.Uid(2)))
@@ -288,16 +325,21 @@ Public Class ProgramJobsTests
             P.Reply("OK", "forgot")
             P.Present(P.Uid(1))
             Assert.Equal(1, List.Items.Count)
-            Assert.StartsWith("Policy Violation: THIS TOOL IS SUPPOSED TO BE CHECKED IN ALREADY!", P.Dialogs.Last)
+            Assert.StartsWith("Policy Violation: THIS TOOL IS SUPPOSED TO BE CHECKED IN ALREADY!  (Zone = " & P.Zone & ")", P.Dialogs.Last)
             Assert.Equal("Policy Violation - Item checking in to zone while already in zone.  Reason:  forgot",
                          H.Query("SELECT Remarks FROM ActivityLog WHERE ToolID = @p0 AND ActionCode = 'I'", P.Id & "Drill").Rows(0)(0))
-            ' The reader stays off until Restart Reader.
-            P.WaitFor(Function() P.Text("tsslReaderStatus") = "On-Line", "the reader to stop")
-            P.Click("btnRestartReader")
-            P.WaitFor(Function() P.Text("tsslReaderStatus") = "(( Scanning ))", "the reader to scan")
+            ' The reader goes on to the next tag.
             P.Present(P.Uid(2))
             Assert.Equal("Employee Tag", P.Text("tsslMessage"))
             Assert.Equal(1, List.Items.Count)
+
+            ' The link to the reader is lost and comes back: the session reads tags again.
+            Dim Port As Integer = P.Sim.Port
+            P.Sim.Dispose()
+            Using Back As New ReaderSimProcess("s002", "", Port)
+                Back.Send("ADD " & P.Uid(3))
+                P.WaitFor(Function() P.Text("lblTagID") = P.Uid(3), "a read after the reader came back")
+            End Using
         End Using
     End Sub
 
@@ -305,6 +347,7 @@ Public Class ProgramJobsTests
     Public Sub Job5_CheckOutByTagAndManuallyThenSaveAndClose()
         Using P As New H(Db)
             P.SeedTool("Wrench", Status.CheckedIn, P.Uid(1))
+            P.SeedTool("Saw", Status.CheckedIn, InZone:=P.Id & "Z2")
             DBMgr.InsertTool(New ToolRecord(P.Id & "Rags", "Rags") With {.TagID = "MAN" & P.Id, .ToolStatus = Status.CheckedIn,
                 .Quantity = 3, .CurrentZone = P.Zone, .CurrentWorkGroup = P.WorkGroup})
             Dim List As ListView = Begin(P, "btnCheckOutTools")
@@ -327,6 +370,12 @@ Public Class ProgramJobsTests
             Assert.Equal(2, H.Count("SELECT 1 FROM ActivityLog WHERE ToolID LIKE @p0 AND ActionCode = 'O' AND Zone = @p1", P.Id & "%", P.Zone))
             Assert.Equal(1, Logins(P, "O"))
             Assert.Equal(0, P.Member(Of ListView)("lvTemplate").Items.Count)
+
+            ' From All Work Groups: the zone's tools only.
+            P.ShowTab("All Work Groups")
+            P.Reply(Nothing, P.Badge)
+            P.Click("btnCheckOutTools")
+            Assert.DoesNotContain(P.Id & "Saw", Texts(List))
         End Using
     End Sub
 
@@ -337,7 +386,17 @@ Public Class ProgramJobsTests
             P.SeedTool("Rags", Status.CheckedIn, "", 3)
             P.SeedTool("Gone", Status.CheckedOut, P.Uid(1))
             P.SeedTool("Level", Status.CheckedIn, P.Uid(2), InZone:=Zone2)
+            P.SeedTool("Nails", Status.CheckedIn, P.Uid(4), 5)
+            P.SeedTool("Screws", Status.CheckedIn, P.Uid(5), 5)
             Dim List As ListView = Begin(P, "btnCheckOutTools")
+            Dim Row As Func(Of String, ListViewItem) = Function(Name) List.Items.Cast(Of ListViewItem).Single(Function(I) I.Text = P.Id & Name)
+            ' A quantity that is no number, or more than are checked in, checks nothing out and the
+            ' reader reads on.
+            P.Reply("OK", "abc")
+            P.Present(P.Uid(4))
+            P.Reply("OK", "9")
+            P.Present(P.Uid(5))
+            Assert.Equal({"5", "5"}, {Row("Nails").SubItems(2).Text, Row("Screws").SubItems(2).Text})
             P.Present(P.Uid(3))
             Assert.Equal("Unknown Item - Tag Not Associated", P.Text("tsslMessage"))
             P.Click("btnRestartReader")
@@ -350,22 +409,25 @@ Public Class ProgramJobsTests
             P.Reply("OK")
             P.Present(P.Uid(2))
             Assert.Contains("supposed to be checked in to " & Zone2, P.Dialogs.Last)
-            Assert.Equal(Color.LightGreen, List.Items(1).BackColor)
+            Assert.Equal(Color.LightGreen, Row("Level").BackColor)
             ' Manual Check Out with nothing selected, then with a quantity that is no number.
-            List.Items(0).Selected = True
+            Row("Rags").Selected = True
             List.SelectedItems.Clear()
             P.Click("btnManualCheckOut")
             Assert.Equal("A record must be selected to proceed", P.Member(Of NotifyIcon)("NotifyInfo").BalloonTipText)
-            List.Items(0).Selected = True
+            Row("Rags").Selected = True
             P.Reply("OK", "abc")
             P.Reply("OK")
             P.Click("btnManualCheckOut")
             Assert.Contains("Error during manual checkout", P.Dialogs.Last)
-            Assert.Equal("3", List.Items(0).SubItems(2).Text)
+            Assert.Equal("3", Row("Rags").SubItems(2).Text)
+            ' The reader is on again.
+            P.Present(P.Uid(6))
+            Assert.Equal("Unknown Item - Tag Not Associated", P.Text("tsslMessage"))
             P.Reply("OK")
             P.Click("DeleteItemFromCheckInOut")
             Assert.Contains("Items can only be deleted when in Check-In mode", P.Dialogs.Last)
-            Assert.Equal(2, List.Items.Count)
+            Assert.Equal(4, List.Items.Count)
         End Using
     End Sub
 

@@ -34,14 +34,15 @@ Namespace Global.NapexCommon
             mConnection = mFactory.CreateConnection()
             mConnection.ConnectionString = ConnectionString
             mKeepConnectionOpen = KeepConnectionOpen
-            Run(Of Object)(Nothing, Nothing)
+            Run(Of Object)(Nothing, Nothing, Nothing)
         End Sub
 
         ''' <summary>
-        ''' Returns the rows of the statement's result in Tables(0).
+        ''' Returns the rows of the statement's result in Tables(0). Values are the statement's
+        ''' parameters @p0, @p1...
         ''' </summary>
-        Public Function ExecuteQuery(ByVal Sql As String) As DataSet
-            Return Run(Sql, Function(Cmd)
+        Public Function ExecuteQuery(ByVal Sql As String, ByVal ParamArray Values() As Object) As DataSet
+            Return Run(Sql, Values, Function(Cmd)
                                 Dim Result As New DataSet
                                 Dim Adapter As DbDataAdapter = mFactory.CreateDataAdapter()
                                 Adapter.SelectCommand = Cmd
@@ -51,30 +52,37 @@ Namespace Global.NapexCommon
         End Function
 
         ''' <summary>
-        ''' Returns the number of rows the statement touched.
+        ''' Returns the number of rows the statement touched. Values are its parameters @p0, @p1...
         ''' </summary>
-        Public Function ExecuteNonQuery(ByVal Sql As String) As Integer
-            Return Run(Sql, Function(Cmd) Cmd.ExecuteNonQuery())
+        Public Function ExecuteNonQuery(ByVal Sql As String, ByVal ParamArray Values() As Object) As Integer
+            Return Run(Sql, Values, Function(Cmd) Cmd.ExecuteNonQuery())
         End Function
 
         ''' <summary>
         ''' Returns the first column of the first row, or Nothing when there is no row.
         ''' </summary>
         Public Function ExecuteScalar(ByVal Sql As String) As Object
-            Return Run(Sql, Function(Cmd) Cmd.ExecuteScalar())
+            Return Run(Sql, New Object() {}, Function(Cmd) Cmd.ExecuteScalar())
         End Function
 
         ''' <summary>
-        ''' Opens the connection if needed and hands Work a command holding Sql; with no Work it only
-        ''' opens. Errors reach the caller as the provider throws them.
+        ''' Opens the connection if needed and hands Work a command holding Sql and Values as its
+        ''' parameters @p0, @p1...; with no Work it only opens. Errors reach the caller as the
+        ''' provider throws them.
         ''' </summary>
-        Private Function Run(Of T)(ByVal Sql As String, ByVal Work As Func(Of DbCommand, T)) As T
+        Private Function Run(Of T)(ByVal Sql As String, ByVal Values() As Object, ByVal Work As Func(Of DbCommand, T)) As T
             SyncLock mConnection
                 Try
                     If mConnection.State <> ConnectionState.Open Then mConnection.Open()
                     If Work Is Nothing Then Return Nothing
                     Using Cmd As DbCommand = mConnection.CreateCommand()
                         Cmd.CommandText = Sql
+                        For i As Integer = 0 To Values.Length - 1
+                            Dim Parameter As DbParameter = Cmd.CreateParameter()
+                            Parameter.ParameterName = "@p" & i
+                            Parameter.Value = If(Values(i), DBNull.Value)
+                            Cmd.Parameters.Add(Parameter)
+                        Next
                         Return Work(Cmd)
                     End Using
                 Finally
