@@ -267,13 +267,7 @@ Public Class ToolRecord
         End Get
         Set(value As Image)
             _PhotoIMage = value
-            PhotoBytes = Nothing
-            If value IsNot Nothing Then
-                Using imgstream As New MemoryStream
-                    value.Save(imgstream, Imaging.ImageFormat.Png)
-                    PhotoBytes = imgstream.ToArray()
-                End Using
-            End If
+            PhotoBytes = ImageToBytes(value)
         End Set
     End Property
 

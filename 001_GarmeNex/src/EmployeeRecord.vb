@@ -72,13 +72,7 @@ Public Class EmployeeRecord
         End Get
         Set(ByVal value As Image)
             _BadgePhotoImage = value
-            Me.BadgePhotoBytes = Nothing
-            If value IsNot Nothing Then
-                Using MemStream As New IO.MemoryStream
-                    value.Save(MemStream, Imaging.ImageFormat.Png)
-                    Me.BadgePhotoBytes = MemStream.ToArray()
-                End Using
-            End If
+            Me.BadgePhotoBytes = ImageToBytes(value)
         End Set
     End Property
 

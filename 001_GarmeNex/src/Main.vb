@@ -44,6 +44,17 @@ Public Module Globals
     Public MessageTimeOut As Integer
     Public PhotoTimeOut As Integer
 
+    ''' <summary>
+    ''' The image as PNG bytes, the form the records keep their photos in; Nothing for no image.
+    ''' </summary>
+    Public Function ImageToBytes(ByVal Img As Image) As Byte()
+        If Img Is Nothing Then Return Nothing
+        Using Stream As New MemoryStream
+            Img.Save(Stream, ImageFormat.Png)
+            Return Stream.ToArray()
+        End Using
+    End Function
+
     ''' <summary> 
     ''' Generate md5 hash of the string 
     ''' </summary> 

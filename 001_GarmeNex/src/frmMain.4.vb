@@ -272,16 +272,15 @@ Partial Public Class frmMain
 
                 'Load the listview.  Items that the emp has already checked out are highlighted
                 For Each Tr As ToolRecord In LocalTools
-                    ' The placeholder that CreateListViewItem gives a record with no last user.
-                    If Tr.LastUser Is Nothing Then Tr.LastUser = New EmployeeRecord("UnKnown", "New Item", "New Item", "UnKnown")
-                    If Tr.LastUser.EmployeeId = Globals.CurrentUserCheckingInOut.EmployeeId Then
+                    ' A record with no last user gets its placeholder in CreateListViewItem.
+                    If Tr.LastUser IsNot Nothing AndAlso Tr.LastUser.EmployeeId = Globals.CurrentUserCheckingInOut.EmployeeId Then
                         AddRecordToCheckInOutListView(Tr, Color.Yellow, False)
                     End If
                 Next
                 ' This second pass adds everyone else's tools after the current worker's yellow
                 ' rows. Tags starting with "MAN" get their own colour.
                 For Each Tr As ToolRecord In LocalTools
-                    If Tr.LastUser.EmployeeId <> Globals.CurrentUserCheckingInOut.EmployeeId Then
+                    If Tr.LastUser Is Nothing OrElse Tr.LastUser.EmployeeId <> Globals.CurrentUserCheckingInOut.EmployeeId Then
                         If Tr.TagID.StartsWith("MAN") Then
                             AddRecordToCheckInOutListView(Tr, Color.LightSteelBlue, False)
                         Else
