@@ -557,7 +557,8 @@ Partial Public Class frmMain
             Emp = ScanBadge(True, "")
             Globals.CurrentState = Globals.AppState.IDLE
 
-            If Emp IsNot Nothing Then
+            ' A badge with no name signs nobody in, as at start-up.
+            If Emp IsNot Nothing AndAlso Not (Emp.FirstName = "" And Emp.LastName = "") Then
 
                 DBMgr.InsertUserLogin(Emp, "I")
                 If Globals.CurrentUsers Is Nothing Then

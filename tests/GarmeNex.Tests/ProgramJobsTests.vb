@@ -137,9 +137,13 @@ Public Class ProgramJobsTests
             P.Start()
             P.Reply("OK", "N" & P.Id)
             P.StartUpLogIn()
-            H.Query("DELETE FROM Employees WHERE EmployeeId = @p0", Nameless.EmployeeId)
             Assert.True(Globals.IsReadOnly)
             Assert.False(Enabled(P, "btnCheckInTools"))
+            ' Nor through the Sign In menu.
+            P.Reply("OK", "N" & P.Id)
+            P.Click("SignInToolStripMenuItem1")
+            H.Query("DELETE FROM Employees WHERE EmployeeId = @p0", Nameless.EmployeeId)
+            Assert.True(Globals.CurrentUsers Is Nothing OrElse Globals.CurrentUsers.Count = 0)
             Assert.Equal(0, H.Count("SELECT 1 FROM UserActivity WHERE UserID = @p0", Nameless.EmployeeId))
         End Using
     End Sub
