@@ -287,11 +287,11 @@ Public Class DBControl
     ''' <summary>
     ''' Errors return False rather than throwing.
     ''' </summary>
-    Public Function DeleteEmployeeById(ByVal EmployeeeId As String) As Boolean
+    Public Function DeleteEmployeeById(ByVal EmployeeId As String) As Boolean
         Dim sQ As String
 
         Try
-            sQ = String.Format("DELETE FROM Employees WHERE EmployeeId = '{0}'", EscapeSql(EmployeeeId))
+            sQ = String.Format("DELETE FROM Employees WHERE EmployeeId = '{0}'", EscapeSql(EmployeeId))
             Return (DA.ExecuteNonQuery(sQ) = 1)
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.Err, "Error in " & New System.Diagnostics.StackFrame().GetMethod().Name & "().", NapexCommon.Utilities.getFullErrorMessage(ex))
@@ -556,7 +556,7 @@ Public Class DBControl
         Dim sVal As String = ""
         Try
             sQ = "Select count(*) from employees"
-            sVal = DA.executeScalar(sQ)
+            sVal = DA.ExecuteScalar(sQ)
             If IsNumeric(sVal) Then
                 Return CInt(sVal)
             End If
@@ -714,7 +714,7 @@ Finish:
             ' An existing employee is left unchanged and True is returned, so names and tag are
             ' never updated here.
             sQ = "Select employeeID from Employees Where EmployeeID = '" & EscapeSql(EmployeeRec.EmployeeId) & "'"
-            If DA.executeScalar(sQ) = EmployeeRec.EmployeeId Then Return True
+            If DA.ExecuteScalar(sQ) = EmployeeRec.EmployeeId Then Return True
             sQ = String.Format("INSERT INTO Employees ( EmployeeId, LastName, FirstName, TagID ) VALUES ( {0}, {1}, {2}, {3} )", StringToInsertValue(EmployeeRec.EmployeeId, 250, False), StringToInsertValue(EmployeeRec.LastName, 50, False), StringToInsertValue(EmployeeRec.FirstName, 50, False), StringToInsertValue(EmployeeRec.TagID, 250, False))
             Return (DA.ExecuteNonQuery(sQ) = 1)
         Catch ex As Exception

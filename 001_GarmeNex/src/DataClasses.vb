@@ -39,7 +39,7 @@ Public Class ToolRecord
     Public Remarks As String
     Public PhotoFilePaths As List(Of String)
     Public PhotoBytes() As Byte
-    Private _PhotoIMage As Image
+    Private _PhotoImage As Image
 
     Public Enum ToolStatusEnum
         CheckedOut = 0
@@ -266,7 +266,7 @@ Public Class ToolRecord
             Return oImage
         End Get
         Set(value As Image)
-            _PhotoIMage = value
+            _PhotoImage = value
             PhotoBytes = ImageToBytes(value)
         End Set
     End Property

@@ -5,7 +5,7 @@ Imports System.Security.Cryptography
 Imports System.IO
 Imports System.Text
 Imports RenleTro.RFID.DalmeLix
-Imports system.Drawing.Imaging
+Imports System.Drawing.Imaging
 Imports System.Runtime.InteropServices
 Public Module Globals
     Public IsReadOnly As Boolean

@@ -28,16 +28,16 @@ Public Class SystemManager
             ' The old controller's handlers are removed first, so a replaced controller no longer
             ' raises tag reads here.
             If Not mS002Ctrl Is Nothing Then
-                RemoveHandler mS002Ctrl.StatusChange, AddressOf ms002Ctrl_StatusChange
-                RemoveHandler mS002Ctrl.RFIDTagsRead, AddressOf mS002ctrl_RFIDTagsRead
+                RemoveHandler mS002Ctrl.StatusChange, AddressOf mS002Ctrl_StatusChange
+                RemoveHandler mS002Ctrl.RFIDTagsRead, AddressOf mS002Ctrl_RFIDTagsRead
             End If
             mS002Ctrl = mNewS002Controller
             ' The S002Comm is captured at assignment. A later change to the controller's S002Comm
             ' property is not seen by ReadTagData until S002Ctrl is set again.
             mS002Comm = If(mS002Ctrl Is Nothing, Nothing, mS002Ctrl.S002Comm)
             If Not mS002Ctrl Is Nothing Then
-                AddHandler mS002Ctrl.StatusChange, AddressOf ms002Ctrl_StatusChange
-                AddHandler mS002Ctrl.RFIDTagsRead, AddressOf mS002ctrl_RFIDTagsRead
+                AddHandler mS002Ctrl.StatusChange, AddressOf mS002Ctrl_StatusChange
+                AddHandler mS002Ctrl.RFIDTagsRead, AddressOf mS002Ctrl_RFIDTagsRead
             End If
 
         End Set
@@ -105,7 +105,7 @@ Public Class SystemManager
 
     End Sub
 
-    Sub ms002Ctrl_StatusChange(ByVal Sender As S002Controller, ByVal Status As S002Controller.ReaderTask)
+    Sub mS002Ctrl_StatusChange(ByVal Sender As S002Controller, ByVal Status As S002Controller.ReaderTask)
 
     End Sub
 
@@ -129,7 +129,7 @@ Public Class SystemManager
     ''' With no Try here, an exception from a TagRead handler propagates into the S002 control
     ''' thread, which reports Errored.
     ''' </summary>
-    Sub mS002ctrl_RFIDTagsRead(ByVal Sender As S002Controller, ByVal TagList As System.Collections.Generic.List(Of UInt64))
+    Sub mS002Ctrl_RFIDTagsRead(ByVal Sender As S002Controller, ByVal TagList As System.Collections.Generic.List(Of UInt64))
 
         For Each tag As UInt64 In TagList
             ProcessTagRead(tag)

@@ -1,6 +1,6 @@
-Imports Renletro
-Imports Renletro.RFID
-Imports Renletro.Logger
+Imports RenleTro
+Imports RenleTro.RFID
+Imports RenleTro.Logger
 
 Imports System.Data.SqlClient
 Imports System.Threading

@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.IO.Ports
 Imports System.Threading
 Imports System.Windows.Forms
-Imports system.Drawing
+Imports System.Drawing
 Imports RenleTro.RFID.ISO15693
 Imports RenleTro.RFID.NXP
 
@@ -119,7 +119,7 @@ Partial Public Class frmMain
     Private Sub EditItemFromMainScreen(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvTemplate.DoubleClick
         Dim lvParent As ListView = sender
         Dim ItemRec As ToolRecord = Nothing
-        If (lvparent.SelectedItems IsNot Nothing) AndAlso (lvparent.SelectedItems.Count > 0) Then
+        If (lvParent.SelectedItems IsNot Nothing) AndAlso (lvParent.SelectedItems.Count > 0) Then
             ItemRec = lvParent.SelectedItems.Item(0).Tag
             Dim frmEditItemRec As New frmEditToolRecord(ItemRec)
             frmEditItemRec.ShowDialog()
@@ -142,7 +142,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub lvtemplate_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvTemplate.MouseHover
+    Private Sub lvTemplate_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvTemplate.MouseHover
         Try
             ShowToolPicOnMainTemplate(sender, e)
         Catch ex As Exception

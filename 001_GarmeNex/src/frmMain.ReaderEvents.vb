@@ -86,11 +86,11 @@ Partial Public Class frmMain
         End Try
 
     End Sub
-    Public Sub mS002ctrl_StatusChange(ByVal Sender As S002Controller, ByVal Status As S002Controller.ReaderTask)
+    Public Sub mS002Ctrl_StatusChange(ByVal Sender As S002Controller, ByVal Status As S002Controller.ReaderTask)
 
         Try
             If Me.InvokeRequired Then
-                Me.BeginInvoke(New S002Controller.StatusChangeDelegate(AddressOf mS002ctrl_StatusChange), Sender, Status)
+                Me.BeginInvoke(New S002Controller.StatusChangeDelegate(AddressOf mS002Ctrl_StatusChange), Sender, Status)
             Else
                 ' We are on the proper gui thread and may access controls
                 '

@@ -185,7 +185,7 @@ Partial Public Class frmMain
                     ' The status handler, Start and the SysMgr link are set only after a
                     ' successful connect. On failure SysMgr.S002Ctrl is not assigned.
                     If mS002Ctrl.S002Comm.IsConnected Then
-                        AddHandler mS002Ctrl.StatusChange, AddressOf mS002ctrl_StatusChange
+                        AddHandler mS002Ctrl.StatusChange, AddressOf mS002Ctrl_StatusChange
                         mS002Ctrl.Start()
                         SysMgr.S002Ctrl = mS002Ctrl
                         UpdateS002State(S002Controller.ReaderTask.Idle)

@@ -15,7 +15,7 @@ Imports System.Runtime.InteropServices
 
 Imports System.Data.DataTable
 Imports RenleTro
-Imports system.Data.Linq
+Imports System.Data.Linq
 
 Imports RenleTro.RFID.NXP
 

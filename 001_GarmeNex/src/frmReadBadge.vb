@@ -17,7 +17,7 @@ Public Class frmReadBadge
         Try
             If DBMgr Is Nothing Then
                 If TestSQLConnectionString(My.Settings.SQLConnectionString) Then
-                    DBMgr = New DBControl(My.Settings.SqlConnectionString)
+                    DBMgr = New DBControl(My.Settings.SQLConnectionString)
                 Else
                     If MsgBox("There was an error reaching the database, would you like to go into setup to correct the problem?", MsgBoxStyle.YesNo, "Database Error") = MsgBoxResult.Yes Then
                         Dim frmSetup As New frmSetup

@@ -67,7 +67,7 @@ Public Class frmViewLogs
                     If Not tnDay Is Nothing Then
                         tnFile = New TreeNode(sDate)
                         ' Only file nodes carry a Tag; the root, year and month nodes keep
-                        ' Nothing, which is how AFterTreeSelect tells them apart.
+                        ' Nothing, which is how AfterTreeSelect tells them apart.
                         tnFile.Tag = File
                         tnDay.Nodes.Add(tnFile)
                     End If
@@ -83,10 +83,10 @@ Public Class frmViewLogs
     End Sub
 
     Private Sub tvLogs_AfterSelect(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvLogs.AfterSelect
-        AFterTreeSelect()
+        AfterTreeSelect()
     End Sub
 
-    Private Sub AFterTreeSelect()
+    Private Sub AfterTreeSelect()
         Dim sr As StreamReader
         Dim tn As TreeNode
 
