@@ -175,7 +175,7 @@ Public Class DBControl
     Public Function GetPhotosForTool(ByVal ToolID As String) As List(Of String)
         'Gets the photos for a given tool
         Dim sQ As String = ""
-        Dim arPhotList As New List(Of String)
+        Dim PhotoList As New List(Of String)
         Dim sFile As String = ""
         Try
             sQ = "Select * from PhotoInfo Where ToolID = '" & EscapeSql(ToolID) & "'"
@@ -187,9 +187,9 @@ Public Class DBControl
                 Else
                     sFile = sFile & "\" & DR("FileName").ToString
                 End If
-                arPhotList.Add(sFile)
+                PhotoList.Add(sFile)
             Next
-            Return arPhotList
+            Return PhotoList
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.Err, "Error retrieving photos for tool: " & ToolID, NapexCommon.Utilities.getFullErrorMessage(ex))
         End Try
@@ -937,16 +937,16 @@ Finish:
     ''' Updates when the ToolID exists and inserts otherwise. A False from either is raised as an
     ''' exception, so a ToolID held by several rows makes the update, and so the save, fail.
     ''' </summary>
-    Public Function SaveTool(ByVal TRex As ToolRecord) As Boolean
+    Public Function SaveTool(ByVal TR As ToolRecord) As Boolean
         Try
-            If ToolExists(TRex.ToolId) Then
-                If UpdateTool(TRex) Then
+            If ToolExists(TR.ToolId) Then
+                If UpdateTool(TR) Then
                     Return True
                 Else
                     Throw New Exception("Error Updating Tool - Error Unknown")
                 End If
             Else
-                If InsertTool(TRex) Then
+                If InsertTool(TR) Then
                     Return True
                 Else
                     Throw New Exception("Error Creating New Tool in Database - Error Unknown")

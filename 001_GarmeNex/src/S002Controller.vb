@@ -97,7 +97,7 @@ Public Class S002Controller
         ' both outrank auto scan. mAutoScanEvent is manual-reset, so while scanning it stays set
         ' and each wait returns at once, repeating the inventory about every 100 ms.
         Dim WaitHandles() As System.Threading.WaitHandle = New System.Threading.WaitHandle(2) {ShutdownEvent, mCommandQueue.WaitDequeue, mAutoScanEvent}
-        Dim ret As Integer
+        Dim WaitResult As Integer
 
         RunFlag = False
 
@@ -127,11 +127,11 @@ Public Class S002Controller
                     ' once, below.
                     RunFlag = True
                 Else
-                    ret = System.Threading.WaitHandle.WaitAny(WaitHandles, mWakeupInterval, False)
+                    WaitResult = System.Threading.WaitHandle.WaitAny(WaitHandles, mWakeupInterval, False)
                     ' 258 is WaitHandle.WaitTimeout. Reader info is refreshed only when nothing
                     ' was signalled for mWakeupInterval ms, so an active scan or a steady flow of
                     ' commands never triggers the refresh.
-                    If ret = 258 Then
+                    If WaitResult = 258 Then
                         'refresh the reader information; the reader is marked as disconnected
                         'if the status retrieval was not successful.
                         If Not mS002.UpdateReaderInfo() Then

@@ -151,14 +151,14 @@ Public Class SystemManager
         ' The upper bound is 32, so the buffer holds 33 bytes. GetString decodes all of them, so
         ' unfilled zero bytes appear as NUL characters in the result.
         Dim bTagData(32) As Byte
-        Dim aByte As New System.Text.UTF8Encoding
+        Dim Utf8 As New System.Text.UTF8Encoding
 
         Try
             Select Case Reader_Type
                 Case ReaderType.S002
 
                     If mS002Comm.ISOReadTagBuffer(TagID, 0, 8, bTagData, 4) Then
-                        sTagData = aByte.GetString(bTagData)
+                        sTagData = Utf8.GetString(bTagData)
                         ReadTagData = sTagData
                     Else
                         ' A read failure returns the text "Error" instead of throwing, so callers

@@ -144,7 +144,7 @@ Public Class clsCamera
         Dim imageFile As WIA.ImageFile
         Dim imageFileName As String
         Dim index As Integer
-        Dim savefile As Boolean
+        Dim Searching As Boolean
 
         Try
             ' Throws when SelectedDevice is Nothing because GetDevice has not set one; the error
@@ -181,12 +181,12 @@ Public Class clsCamera
                 ' is saved as 3.jpg. SavePath must end with a separator, as the constructor's
                 ' value does.
                 index = 1
-                savefile = True
-                While savefile = True
+                Searching = True
+                While Searching = True
                     imageFileName = SavePath & index.ToString & ".jpg"
                     If File.Exists(imageFileName) = False Then
                         imageFile.SaveFile(imageFileName)
-                        savefile = False
+                        Searching = False
                     End If
                     Me.CameraMemoryStream = New MemoryStream(CType(imageFile.FileData.BinaryData, Byte()))
                     'reports back if successful or not

@@ -28,18 +28,18 @@ Public Class frmLoadToolTable
         Dim items As String() = Nothing
         Dim tmpTool As ToolRecord
         Dim TRs As List(Of ToolRecord)
-        Dim LoadTo As Date
+        Dim LastUpdated As Date
         Dim FName As String
         Dim FPath As String
         Dim bLoadTable As Boolean
 
         Try
-            LoadTo = DBMgr.CatIDLastUpdated
+            LastUpdated = DBMgr.CatIDLastUpdated
             ' A Nothing date means no recorded update, so the table is loaded. Example: last
             ' update yesterday 09:00, now 10:00, which is more than one day, so it loads.
-            If LoadTo <> Nothing Then
+            If LastUpdated <> Nothing Then
                 ' check to see if table updated in last day
-                If LoadTo < Now.AddDays(-1) Then
+                If LastUpdated < Now.AddDays(-1) Then
                     bLoadTable = True
                 End If
             Else

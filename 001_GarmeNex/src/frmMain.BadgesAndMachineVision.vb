@@ -110,9 +110,8 @@ Partial Public Class frmMain
                         Dim NetCredential As New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
                         NewtonWS.Credentials = NetCredential
 
-                        ' This local Now shadows the VB Now function and holds the start time for
-                        ' the 30-second polling limit.
-                        Dim Now As DateTime = Microsoft.VisualBasic.Now
+                        ' Start time for the 30-second polling limit.
+                        Dim PollStart As DateTime = Microsoft.VisualBasic.Now
 
                         ' Shown modeless and painted with DoEvents, because the polling loop below
                         ' blocks the UI thread.
@@ -149,7 +148,7 @@ Partial Public Class frmMain
 
                             ' The timeout is checked only between getBadgeInfo calls, so a call
                             ' that blocks delays the exit by its own duration.
-                            If Now.AddSeconds(30) < Microsoft.VisualBasic.Now Then
+                            If PollStart.AddSeconds(30) < Microsoft.VisualBasic.Now Then
                                 WaitForBadge.Close()
                                 Exit Do
                             End If
@@ -418,7 +417,7 @@ Partial Public Class frmMain
 
                     Dim FileCount As Integer = 0
 
-                    Dim SaveFolder As Boolean
+                    Dim Searching As Boolean
 
                     ' This requires a signed-in user. If CurrentUserCheckingInOut is Nothing,
                     ' reading EmployeeId throws and the outer handler reports it.
@@ -465,13 +464,13 @@ Partial Public Class frmMain
                         ' MV_42_1.jpg exists, the photo is saved as MV_42_2.jpg, so earlier photos
                         ' are never overwritten.
                         Dim FileNamePath = Loc & NewToolID & "_" & FileCount.ToString & ".jpg"
-                        SaveFolder = True
-                        Do While SaveFolder = True ' Check for overwrites
+                        Searching = True
+                        Do While Searching = True ' Check for overwrites
                             If System.IO.File.Exists(FileNamePath) Then
                                 FileCount += 1
                                 FileNamePath = Loc & NewToolID & "_" & FileCount.ToString & ".jpg"
                             Else
-                                SaveFolder = False
+                                Searching = False
                             End If
                         Loop
 

@@ -417,7 +417,7 @@ Partial Public Class frmMain
         ' database lookups below use this string.
         Dim TagStr As String = TagID.ToString("X16")
         Dim TR As ToolRecord = Nothing
-        Dim Disp As Byte
+        Dim EasError As Byte
         Dim TagAlreadyExists As Boolean = False
         Try
 
@@ -463,14 +463,14 @@ Partial Public Class frmMain
                                 End If
 
 
-                                Dim FN As String = InputBox("Enter User First Name", "First Name")
-                                Dim LN As String = InputBox("Enter the Last Name", "Last Name")
+                                Dim FirstName As String = InputBox("Enter User First Name", "First Name")
+                                Dim LastName As String = InputBox("Enter the Last Name", "Last Name")
                                 ' Both names are required. Otherwise no employee is inserted, and
                                 ' the lookup below returns whatever the database already holds.
-                                If Not FN = "" And Not LN = "" Then
+                                If Not FirstName = "" And Not LastName = "" Then
                                     ' Last name is passed before first name. The ID comes from
                                     ' GenerateMD5Hash of the tag string.
-                                    Dim Emp As New EmployeeRecord(Globals.GenerateMD5Hash(TagStr), LN, FN, TagStr)
+                                    Dim Emp As New EmployeeRecord(Globals.GenerateMD5Hash(TagStr), LastName, FirstName, TagStr)
                                     Globals.DBMgr.InsertEmployee(Emp)
                                     'Now we try again
                                 Else
@@ -706,7 +706,7 @@ Partial Public Class frmMain
                 ' A failed send is ignored, a failed parse is only logged, and exceptions are
                 ' swallowed. EAS problems never undo the handling above.
                 If SysMgr.S002Ctrl.S002Comm.ISOCmdExec(S002ISO15693RequestType.ISO15693Request, SLI.BuildSetEAS(TagID), Resp) Then
-                    If SLI.ParseSetEAS(Resp, Disp) = False Then
+                    If SLI.ParseSetEAS(Resp, EasError) = False Then
                         AppLogger.LogMsgUncond(LogLevel.ERR, "Error Setting EAS bit")
 
                     End If

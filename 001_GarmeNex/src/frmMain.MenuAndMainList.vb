@@ -26,7 +26,7 @@ Partial Public Class frmMain
         Dim report As String = ""
         Dim cellText As New List(Of KeyValuePair(Of String, String))
         Dim frmWeb As frmWebBrowser = Nothing
-        Dim TimeInZoneByUser As Hashtable
+        Dim TimeInZoneByWorkGroup As Hashtable
         Dim AllEmpIDs As List(Of String) = Nothing
         Try
             If CurrentZone = "" Then
@@ -51,22 +51,22 @@ Partial Public Class frmMain
                 For Each empID In AllEmpIDs
                     AllEmpRecs.Add(DBMgr.GetWorkerTimeInZone(empID))
                 Next
-                TimeInZoneByUser = New Hashtable
+                TimeInZoneByWorkGroup = New Hashtable
                 ' The first employee seen for a work group creates its entry, and each later
                 ' employee in that group adds to it. Without the key check, Hashtable.Add would
                 ' throw on a duplicate group.
                 For Each emp In AllEmpRecs
-                    If Not TimeInZoneByUser.ContainsKey(emp.CurrentWorkGroup) Then
-                        TimeInZoneByUser.Add(emp.CurrentWorkGroup, emp.MinutesInZone)
+                    If Not TimeInZoneByWorkGroup.ContainsKey(emp.CurrentWorkGroup) Then
+                        TimeInZoneByWorkGroup.Add(emp.CurrentWorkGroup, emp.MinutesInZone)
                     Else
                         ' Hashtable stores values as Object, so the running total has to be
                         ' converted back to Integer before adding.
-                        TimeInZoneByUser(emp.CurrentWorkGroup) = CInt(TimeInZoneByUser(emp.CurrentWorkGroup)) + emp.MinutesInZone
+                        TimeInZoneByWorkGroup(emp.CurrentWorkGroup) = CInt(TimeInZoneByWorkGroup(emp.CurrentWorkGroup)) + emp.MinutesInZone
                     End If
                 Next
                 ' Hashtable enumeration order is unspecified, so the report rows are not sorted by
                 ' work package.
-                For Each DEntry As DictionaryEntry In TimeInZoneByUser
+                For Each DEntry As DictionaryEntry In TimeInZoneByWorkGroup
                     report &= "<tr><td>" & DEntry.Key.ToString & "</td><td>" & DEntry.Value.ToString & "</td></tr>"
                 Next
                 report &= "</Table></html>"

@@ -8,7 +8,7 @@ Partial Public Class frmMain
     Private Sub btnTakePicture_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTakePicture.Click
         Dim PhotoNumber As Integer
         Dim FileName As String = ""
-        Dim Finished As Boolean = True
+        Dim Searching As Boolean = True
 
         Dim PhotoPathOnlyFileName As String = ""
         Dim PhotoPathOnlyDirectory As String
@@ -72,14 +72,14 @@ Partial Public Class frmMain
             PhotoNumber = 1
             PhotoPathOnlyFileName = ToolRecordToUpdate.ToolId
             PhotoFileNameToSave = PhotoPathOnlyDirectory & PhotoPathOnlyFileName & "_" & PhotoNumber.ToString & ".jpg"
-            Do While Finished
+            Do While Searching
 
                 If IO.File.Exists(PhotoFileNameToSave) Then
                     'File Exists, need to iterate to the next number
                     PhotoNumber += 1
                     PhotoFileNameToSave = PhotoPathOnlyDirectory & PhotoPathOnlyFileName & "_" & PhotoNumber.ToString & ".jpg"
                 Else
-                    Finished = False
+                    Searching = False
                 End If
             Loop
 

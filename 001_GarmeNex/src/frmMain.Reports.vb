@@ -16,7 +16,7 @@ Partial Public Class frmMain
 
     Private Sub SyncHandheldToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SyncHandheldToolStripMenuItem.Click
         Dim ToolList As List(Of ToolRecord) = Nothing
-        Dim ToolListNoTagID As List(Of ToolRecord)
+        Dim TaggedTools As List(Of ToolRecord)
         Dim FILENAME As String = My.Application.Info.DirectoryPath & "\FMEXMLTOOLS.xml"
         ' Creating the writer creates or truncates FMEXMLTOOLS.xml in the application folder right
         ' away, before any tools are read from the database.
@@ -31,7 +31,7 @@ Partial Public Class frmMain
             ' those are manual entries for tools and Items in a zone
             ' we don't want to copy those to the Handheld
             If Not ToolList Is Nothing Then
-                ToolListNoTagID = New List(Of ToolRecord)
+                TaggedTools = New List(Of ToolRecord)
                 For Each tool In ToolList
                     ' In VB a Nothing string compares equal to "", so tools with no TagID are
                     ' skipped here and StartsWith below is only called on a non-empty value.
@@ -39,7 +39,7 @@ Partial Public Class frmMain
                         ' StartsWith here is case-sensitive, so only the exact uppercase prefixes
                         ' "MV" and "MAN" are dropped.
                         If Not (tool.TagID.StartsWith("MV") OrElse tool.TagID.StartsWith("MAN")) Then
-                            ToolListNoTagID.Add(tool)
+                            TaggedTools.Add(tool)
                         End If
                     End If
                 Next
@@ -49,7 +49,7 @@ Partial Public Class frmMain
                 Try
                     ' A serialization failure is logged and ends the sync with its message; nothing
                     ' is copied to the device.
-                    SER.Serialize(wr, ToolListNoTagID)
+                    SER.Serialize(wr, TaggedTools)
                     wr.Close()
                 Catch ex As Exception
                     AppLogger.LogMsg(LogLevel.Err, getFullErrorMessage(ex))
@@ -73,8 +73,8 @@ Partial Public Class frmMain
                 Else  ' looks all is good
                     ' The count is the filtered list that was sent, not every tool returned by
                     ' GetAllTools.
-                    AppLogger.LogMsgUncond(LogLevel.Info, ToolListNoTagID.Count.ToString & " tools sent to handheld")
-                    MsgBox(ToolListNoTagID.Count.ToString & " tools sent to the handheld")
+                    AppLogger.LogMsgUncond(LogLevel.Info, TaggedTools.Count.ToString & " tools sent to handheld")
+                    MsgBox(TaggedTools.Count.ToString & " tools sent to the handheld")
                 End If
             End If
         Catch Ex As Exception

@@ -125,25 +125,25 @@ Partial Public Class frmMain
                     mL400Ctrl = New L400Controller
 
                     ReDim L400Patterns(0 To My.Settings.L400Antennas - 1)
-                    For iSettings As Int32 = 0 To My.Settings.L400Antennas - 1
-                        L400Patterns(iSettings) = New MuxPattern
-                        L400Patterns(iSettings).RFTagType = TagType.ISO6B
+                    For iAntenna As Int32 = 0 To My.Settings.L400Antennas - 1
+                        L400Patterns(iAntenna) = New MuxPattern
+                        L400Patterns(iAntenna).RFTagType = TagType.ISO6B
                         ' Each antenna gets its own bit and sends and receives on that same bit.
                         ' Antenna index 2 gives mask 1 << 2 = 4.
-                        L400Patterns(iSettings).EmitChannelMask = 1 << iSettings
-                        L400Patterns(iSettings).RcvChannelMask = 1 << iSettings
-                        L400Patterns(iSettings).PhaseShiftMask = 0
+                        L400Patterns(iAntenna).EmitChannelMask = 1 << iAntenna
+                        L400Patterns(iAntenna).RcvChannelMask = 1 << iAntenna
+                        L400Patterns(iAntenna).PhaseShiftMask = 0
                         ' Only index 1 (the second antenna) uses Antenna2Power. Every other
                         ' antenna, including a third or fourth, uses Antenna1Power.
-                        If iSettings = 1 Then
-                            L400Patterns(iSettings).OutPutPower_mW = My.Settings.Antenna2Power
+                        If iAntenna = 1 Then
+                            L400Patterns(iAntenna).OutPutPower_mW = My.Settings.Antenna2Power
                         Else
-                            L400Patterns(iSettings).OutPutPower_mW = My.Settings.Antenna1Power
+                            L400Patterns(iAntenna).OutPutPower_mW = My.Settings.Antenna1Power
                         End If
 
                         ' Each pattern stops after 200 ms or 5 rounds, whichever comes first.
-                        L400Patterns(iSettings).MaxTime_ms = 200
-                        L400Patterns(iSettings).MaxRounds = 5
+                        L400Patterns(iAntenna).MaxTime_ms = 200
+                        L400Patterns(iAntenna).MaxRounds = 5
                     Next
 
                     mL400Ctrl = New L400Controller(My.Settings.L400IPAddress, L400Patterns)
@@ -177,10 +177,10 @@ Partial Public Class frmMain
                     End If
 
                     ' 38400 baud, 8 data bits, no parity, 1 stop bit.
-                    Dim btnCon As New FTDIUSBConnection(strComPort, 38400, Data_Bits.Bits8, Parity.ParityNone, Stop_Bits.OneStop)
-                    mS002Ctrl = New S002Controller(btnCon)
+                    Dim UsbConnection As New FTDIUSBConnection(strComPort, 38400, Data_Bits.Bits8, Parity.ParityNone, Stop_Bits.OneStop)
+                    mS002Ctrl = New S002Controller(UsbConnection)
 
-                    mS002Ctrl.S002Comm.Connect(btnCon)
+                    mS002Ctrl.S002Comm.Connect(UsbConnection)
 
                     ' The status handler, Start and the SysMgr link are set only after a
                     ' successful connect. On failure SysMgr.S002Ctrl is not assigned.

@@ -68,11 +68,11 @@ Public Class frmReadBadge
                     ' The new-user prompt appears only when EmpRec is Nothing after the lookup.
                     If EmpRec Is Nothing Then
                         If MsgBox("Could not find user with User ID " & txtBadgeNumber.Text & ".  Would you like to Create a New User?", MsgBoxStyle.YesNo, "Create New User?") = MsgBoxResult.Yes Then
-                            Dim FingerName As String = InputBox("Enter User First Name", "First Name")
+                            Dim FirstName As String = InputBox("Enter User First Name", "First Name")
                             Dim LastName As String = InputBox("Enter the Last Name", "Last Name")
                             ' Both names are required before a record is inserted.
-                            If ((FingerName <> "")) And ((LastName <> "")) Then
-                                Dim newEmpRec As New EmployeeRecord(EncID, LastName, FingerName, txtBadgeNumber.Text)
+                            If ((FirstName <> "")) And ((LastName <> "")) Then
+                                Dim newEmpRec As New EmployeeRecord(EncID, LastName, FirstName, txtBadgeNumber.Text)
                                 DBMgr.InsertEmployee(newEmpRec)
                             Else
                                 MsgBox("Employee Not Created.  Must have first and last names")

@@ -85,7 +85,7 @@ Public Class frmSetup
     End Sub
 
     ''' <summary>
-    ''' The three handheld and tool-file jobs run with the saved settings, not with unsaved edits
+    ''' The three handheld and tool-file tasks run with the saved settings, not with unsaved edits
     ''' in this window. The sync and the tool load run inside their window's Load and close it.
     ''' </summary>
     Private Sub btnSyncHandHeld_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSyncHandHeld.Click

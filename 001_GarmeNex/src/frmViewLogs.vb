@@ -11,10 +11,10 @@ Public Class frmViewLogs
     Private Sub frmViewLogs_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim tnRoot As New TreeNode("HandHeld Log Files")
         Dim tnYear As TreeNode
-        Dim tnDay As TreeNode
+        Dim tnMonth As TreeNode
         Dim tnFile As TreeNode
         Dim dt As Date
-        Dim S1 As String()
+        Dim LogFiles As String()
         Dim NewYear As Boolean
         Dim NewMonth As Boolean
         Dim sDate As String
@@ -22,9 +22,9 @@ Public Class frmViewLogs
         Dim sYear As String
 
         Try
-            S1 = Directory.GetFiles(DesktopDirectory, "Log_*.txt")
+            LogFiles = Directory.GetFiles(DesktopDirectory, "Log_*.txt")
 
-            For Each File As String In S1
+            For Each File As String In LogFiles
                 ' Files are grouped by creation time, not by anything in the file name.
                 dt = IO.File.GetCreationTime(File)
                 sYear = dt.Year.ToString
@@ -55,21 +55,21 @@ Public Class frmViewLogs
                     For Each nd As TreeNode In tnYear.Nodes
                         If nd.Text = sMonth Then
                             NewMonth = False
-                            tnDay = nd
+                            tnMonth = nd
                             Exit For
                         End If
                     Next
                     If NewMonth Then
-                        tnDay = New TreeNode(sMonth)
-                        tnYear.Nodes.Add(tnDay)
+                        tnMonth = New TreeNode(sMonth)
+                        tnYear.Nodes.Add(tnMonth)
                     End If
 
-                    If Not tnDay Is Nothing Then
+                    If Not tnMonth Is Nothing Then
                         tnFile = New TreeNode(sDate)
                         ' Only file nodes carry a Tag; the root, year and month nodes keep
                         ' Nothing, which is how AfterTreeSelect tells them apart.
                         tnFile.Tag = File
-                        tnDay.Nodes.Add(tnFile)
+                        tnMonth.Nodes.Add(tnFile)
                     End If
                 End If
 

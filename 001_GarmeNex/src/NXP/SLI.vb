@@ -25,12 +25,12 @@ Namespace Global.RenleTro.RFID.NXP
         End Function
 
         ''' <summary>
-        ''' True when the tag confirmed the EAS bit. Disposition gets the tag's ISO error code, 0 on
-        ''' success; a missing reply gives False with Disposition unchanged.
+        ''' True when the tag confirmed the EAS bit. ErrorCode gets the tag's ISO error code, 0 on
+        ''' success; a missing reply gives False with ErrorCode unchanged.
         ''' </summary>
-        Public Shared Function ParseSetEAS(ByVal Response As ISO15693Response, ByRef Disposition As Byte) As Boolean
+        Public Shared Function ParseSetEAS(ByVal Response As ISO15693Response, ByRef ErrorCode As Byte) As Boolean
             If Response Is Nothing Then Return False
-            Disposition = Response.ErrId
+            ErrorCode = Response.ErrId
             Return Not Response.IsError
         End Function
 
