@@ -56,9 +56,7 @@ Public Class DBControl
     ''' given, so none of them may contain ';'.
     ''' </summary>
     Public Function CreateConnectionString(ByVal ServerName As String, ByVal DB As String, ByVal UID As String, ByVal PW As String) As String
-        Dim sReturn As String
-        sReturn = "Data Source=" & ServerName & ";Initial Catalog=" & DB & ";Persist Security Info=True;User ID=" & UID & ";Password=" & PW
-        Return sReturn
+        Return "Data Source=" & ServerName & ";Initial Catalog=" & DB & ";Persist Security Info=True;User ID=" & UID & ";Password=" & PW
 
     End Function
 
@@ -83,13 +81,11 @@ Public Class DBControl
         Dim sQ As String = ""
         Dim ds As DataSet = Nothing
         Dim TRL As New List(Of ToolRecord)
-        Dim NewTR As ToolRecord
         Try
             sQ = "Select * from Tools Where (Status = 'Consumed' OR Status = 'Installed') and CurrentZone = '" & EscapeSql(Zone) & "'"
             ds = DA.ExecuteQuery(sQ)
             For Each dr As DataRow In ds.Tables(0).Rows
-                NewTR = New ToolRecord(dr)
-                TRL.Add(NewTR)
+                TRL.Add(New ToolRecord(dr))
             Next
             Return TRL
         Catch ex As Exception
@@ -133,8 +129,7 @@ Public Class DBControl
             sQ = "Select * from Tools where ToolID = '" & EscapeSql(ToolID) & "'"
             ds = DA.ExecuteQuery(sQ)
             If ds.Tables(0).Rows.Count > 0 Then
-                Dim TR As New ToolRecord(ds.Tables(0).Rows(0))
-                Return TR
+                Return New ToolRecord(ds.Tables(0).Rows(0))
             Else
                 Return Nothing
             End If
@@ -530,7 +525,6 @@ Public Class DBControl
     ''' </summary>
     Public Function GetAllItemsInZone(ByVal Zone As String) As List(Of ToolRecord)
         Dim TRL As New List(Of ToolRecord)
-        Dim NewTR As ToolRecord
         Dim sQ As String = ""
 
         Try
@@ -539,8 +533,7 @@ Public Class DBControl
             AppLogger.LogMsg(LogLevel.Dbg, "GetAllItemsInZone SQL Query = " & sQ)
             oDS = DA.ExecuteQuery(sQ)
             For Each DR As DataRow In oDS.Tables(0).Rows
-                NewTR = New ToolRecord(DR)
-                TRL.Add(NewTR)
+                TRL.Add(New ToolRecord(DR))
             Next
             Return TRL
         Catch ex As Exception
@@ -688,7 +681,6 @@ Finish:
     End Function
     Public Function GetActivityInZone(ByVal WG As String, ByVal Zone As String, ByVal BeginDate As String) As List(Of ToolRecord)
         Dim TRL As New List(Of ToolRecord)
-        Dim NewTR As ToolRecord
         Dim sQ As String = ""
 
         Try
@@ -699,8 +691,7 @@ Finish:
             sQ = "Select * from Tools Where CurrentWorkGroup = '" & WG & "' AND CurrentZone = '" & Zone & "' AND Status = 'CheckedIN' AND LastActivityDateTime > '" & EscapeSql(BeginDate) & "'"
             oDS = DA.ExecuteQuery(sQ)
             For Each DR As DataRow In oDS.Tables(0).Rows
-                NewTR = New ToolRecord(DR)
-                TRL.Add(NewTR)
+                TRL.Add(New ToolRecord(DR))
             Next
             Return TRL
         Catch ex As Exception
@@ -827,12 +818,10 @@ Finish:
 
     End Function
     Public Function CatIDLastUpdated() As DateTime
-        Dim dt As New DateTime
-        Return dt
+        Return New DateTime
 
     End Function
     Public Function GetFENROZAExceptions() As List(Of ActivityRecord)
-        Dim AR As ActivityRecord
         Dim ARL As New List(Of ActivityRecord)
         Dim sQ As String = ""
         Try
@@ -840,8 +829,7 @@ Finish:
             sQ = "Select * from activityLog Where Remarks like 'Policy Violation%' AND TimeStamp >= '" & My.Settings.BeginDate & "' Order By TimeStamp"
             oDS = DA.ExecuteQuery(sQ)
             For Each DR As DataRow In oDS.Tables(0).Rows
-                AR = New ActivityRecord(DR)
-                ARL.Add(AR)
+                ARL.Add(New ActivityRecord(DR))
             Next
             Return ARL
         Catch ex As Exception
@@ -852,7 +840,6 @@ Finish:
   
     Public Function GetAllTools(ByVal BeginDate As String) As List(Of ToolRecord)
         Dim TRL As New List(Of ToolRecord)
-        Dim NewTR As ToolRecord
         Dim sQ As String = ""
 
         Try
@@ -860,8 +847,7 @@ Finish:
             sQ = "Select * from Tools Where LastActivityDateTime >= '" & EscapeSql(BeginDate) & "' Order By CurrentZone, CurrentWorkGroup"
             oDS = DA.ExecuteQuery(sQ)
             For Each DR As DataRow In oDS.Tables(0).Rows
-                NewTR = New ToolRecord(DR)
-                TRL.Add(NewTR)
+                TRL.Add(New ToolRecord(DR))
             Next
             Return TRL
         Catch ex As Exception
@@ -872,7 +858,6 @@ Finish:
     Public Function GetAllItemsByEmployee(ByVal EmployeeID As String, ByVal Zone As String) As List(Of ToolRecord)
         Dim TRL As List(Of ToolRecord) = Nothing
         Dim sQ As String = ""
-        Dim NewTR As ToolRecord
 
         Try
             sQ = "Select * from Tools Where Status = 'CheckedIn' AND CurrentZone = '" & EscapeSql(Zone) & "' AND CurrentEmployeeID = '" & EscapeSql(EmployeeID) & "'"
@@ -880,8 +865,7 @@ Finish:
             ' An empty result still gives an empty list, not Nothing.
             If Not oDS Is Nothing Then TRL = New List(Of ToolRecord)
             For Each dr As DataRow In oDS.Tables(0).Rows
-                NewTR = New ToolRecord(dr)
-                TRL.Add(NewTR)
+                TRL.Add(New ToolRecord(dr))
             Next
             Return TRL
         Catch ex As Exception
@@ -892,7 +876,6 @@ Finish:
     Public Function GetAllCheckedInItems(ByVal BeginDate As String) As List(Of ToolRecord)
         Dim TRL As List(Of ToolRecord) = Nothing
         Dim sQ As String = ""
-        Dim NewTR As ToolRecord
 
         Try
             ' Tools active since BeginDate, as GetAllTools counts them.
@@ -900,8 +883,7 @@ Finish:
             oDS = DA.ExecuteQuery(sQ, CDate(BeginDate))
             If Not oDS Is Nothing Then TRL = New List(Of ToolRecord)
             For Each dr As DataRow In oDS.Tables(0).Rows
-                NewTR = New ToolRecord(dr)
-                TRL.Add(NewTR)
+                TRL.Add(New ToolRecord(dr))
             Next
             Return TRL
         Catch ex As Exception
@@ -979,7 +961,7 @@ Finish:
             sQ = sQ & "SerialNumber = " & StringToInsertValue(TRec.SerialNumber, 50, True) & ", "
             ' Tools.Status holds the enum name, which the 'CheckedIn' filters elsewhere match
             ' against.
-            sQ = sQ & "Status = '" & CType(TRec.ToolStatus, ToolStatus).ToString & "', "
+            sQ = sQ & "Status = '" & TRec.ToolStatus.ToString & "', "
             sQ = sQ & "CurrentZone= " & StringToInsertValue(TRec.CurrentZone, 50, True) & ", "
             sQ = sQ & "CurrentWorkGroup = " & StringToInsertValue(TRec.CurrentWorkGroup, 50, True) & ", "
             sQ = sQ & "CurrentEmployeeID = '" & EscapeSql(TRec.LastUser.EmployeeId) & "', "
@@ -1008,7 +990,7 @@ Finish:
             sQ = sQ & StringToInsertValue(TR.TagID, 50, True) & ", "
             sQ = sQ & StringToInsertValue(TR.Description, 50, True) & ", "
             sQ = sQ & StringToInsertValue(TR.SerialNumber, 50, True) & ", "
-            sQ = sQ & StringToInsertValue(CType(TR.ToolStatus, ToolStatus).ToString, 50, False) & ", "
+            sQ = sQ & StringToInsertValue(TR.ToolStatus.ToString, 50, False) & ", "
             sQ = sQ & StringToInsertValue(TR.CurrentZone, 50, True) & ", "
             sQ = sQ & StringToInsertValue(TR.CurrentWorkGroup, 50, True) & ", "
             ' A missing LastUser stores "UnKnown" as both the employee name and the employee ID.
@@ -1035,15 +1017,13 @@ Finish:
     End Function
     Public Function GetHistory(ByVal CurrentZone As String) As List(Of ActivityRecord)
         Dim ARL As New List(Of ActivityRecord)
-        Dim AC As ActivityRecord
         Dim sQ As String = ""
         Try
             ' Newest entries come first by EntryID. The date filter is on DateIn.
             sQ = "Select * from ActivityLog Where zone = '" & EscapeSql(CurrentZone) & "' AND DateIn >= '" & My.Settings.BeginDate.ToShortDateString & "' Order by EntryID Desc"
             oDS = DA.ExecuteQuery(sQ)
             For Each dr As DataRow In oDS.Tables(0).Rows
-                AC = New ActivityRecord(dr)
-                ARL.Add(AC)
+                ARL.Add(New ActivityRecord(dr))
             Next
             Return ARL
         Catch ex As Exception
@@ -1063,14 +1043,12 @@ Finish:
     End Function
     Public Function BackUpDatabase(ByVal BackUpDir As String) As Boolean
         Dim sQ As String = ""
-        Dim nRetVal As Integer = 0
         Try
             ' SQL Server writes the backup on its own host, so the disk target must be a file path
             ' the server can reach. The database name is taken from the settings as it stands.
             sQ = "BackUp Database " & My.Settings.DBName & " To disk = '" & EscapeSql(BackUpDir) & "'"
             ' A statement that changes no rows, as BACKUP, reports -1; a failed backup throws.
-            nRetVal = DA.ExecuteNonQuery(sQ)
-            Return nRetVal = -1
+            Return DA.ExecuteNonQuery(sQ) = -1
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Exc, "Globals: Exception in DBManager.gethistory: {0}", ex.Message)
             Throw New Exception("Error in " + New System.Diagnostics.StackFrame().GetMethod().Name + "().", ex)
@@ -1113,7 +1091,6 @@ Finish:
         Dim ti As Integer
         Dim tl As Integer
         Dim sQ As String = ""
-        Dim nRetVal As Integer
         ti = 0
         tl = 0
         Try
@@ -1131,8 +1108,7 @@ Finish:
             "Inspected = " & ti.ToString & ", " & _
             "Lanyard = " & tl.ToString & ", " & _
             "Disposition = " & FENROZA_AR.Disposition.ToString & " Where EntryID = '" & FENROZA_AR.EntryID & "'"
-            nRetVal = DA.ExecuteNonQuery(sQ)
-            If nRetVal > 0 Then
+            If DA.ExecuteNonQuery(sQ) > 0 Then
                 Return True
             Else
                 Return False

@@ -273,7 +273,7 @@ Public Class ToolRecord
 
     Public ReadOnly Property Items() As String()
         Get
-            Items = New String() {ToolId, Description, SerialNumber, CatID, MFRName, MFRPart, LastCalDate.ToShortDateString.ToString, CalDueDate.ToShortDateString, InServiceDate.ToShortDateString, OutServiceDate.ToShortDateString, MaxComRating, MaxComCategory, SAMMId, SAMMStatus, ShelfLife, UTCNumber}
+            Items = New String() {ToolId, Description, SerialNumber, CatID, MFRName, MFRPart, LastCalDate.ToShortDateString, CalDueDate.ToShortDateString, InServiceDate.ToShortDateString, OutServiceDate.ToShortDateString, MaxComRating, MaxComCategory, SAMMId, SAMMStatus, ShelfLife, UTCNumber}
         End Get
     End Property
 

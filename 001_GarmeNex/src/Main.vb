@@ -76,10 +76,7 @@ Public Module Globals
             Dim ByteHash As [Byte]() = Md5Provider.ComputeHash(ByteSourceText)
 
             'And then convert it to a string 
-            Dim pString As String = ""
-            Dim uString As String = ""
-            pString = ByteArrayToString(ByteHash)
-            Return pString
+            Return ByteArrayToString(ByteHash)
 
         Catch ex As Exception
 
@@ -128,7 +125,7 @@ Public Class HttpClass
         lxRequest = System.Net.WebRequest.Create(URL)
         ' This strips the "HTTP_" prefix from the enum name, so HTTP_GET becomes "GET" and
         ' HTTP_POST becomes "POST".
-        lxRequest.Method = CType(Method, HTTPMethod).ToString().Substring(5)
+        lxRequest.Method = Method.ToString().Substring(5)
 
         ' The form-urlencoded default applies only to a POST that has data and no caller-supplied
         ' type.

@@ -128,10 +128,10 @@ Public Class S002Controller
                     RunFlag = True
                 Else
                     WaitResult = System.Threading.WaitHandle.WaitAny(WaitHandles, mWakeupInterval, False)
-                    ' 258 is WaitHandle.WaitTimeout. Reader info is refreshed only when nothing
+                    ' Reader info is refreshed only when nothing
                     ' was signalled for mWakeupInterval ms, so an active scan or a steady flow of
                     ' commands never triggers the refresh.
-                    If WaitResult = 258 Then
+                    If WaitResult = System.Threading.WaitHandle.WaitTimeout Then
                         'refresh the reader information; the reader is marked as disconnected
                         'if the status retrieval was not successful.
                         If Not mS002.UpdateReaderInfo() Then

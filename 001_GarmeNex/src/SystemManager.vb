@@ -146,8 +146,6 @@ Public Class SystemManager
 
     Public Function ReadTagData(ByVal TagID As UInt64) As String
 
-        Dim sTagData As String = ""
-
         ' The upper bound is 32, so the buffer holds 33 bytes. GetString decodes all of them, so
         ' unfilled zero bytes appear as NUL characters in the result.
         Dim bTagData(32) As Byte
@@ -158,8 +156,7 @@ Public Class SystemManager
                 Case ReaderType.S002
 
                     If mS002Comm.ISOReadTagBuffer(TagID, 0, 8, bTagData, 4) Then
-                        sTagData = Utf8.GetString(bTagData)
-                        ReadTagData = sTagData
+                        ReadTagData = Utf8.GetString(bTagData)
                     Else
                         ' A read failure returns the text "Error" instead of throwing, so callers
                         ' must compare the returned string.

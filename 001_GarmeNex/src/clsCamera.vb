@@ -1,4 +1,4 @@
-Imports WIA 'Windows Images (in the .NET style)
+Imports WIA 'Windows Image Acquisition
 Imports Microsoft.Win32
 Imports System.IO
 Imports System.Windows.Forms

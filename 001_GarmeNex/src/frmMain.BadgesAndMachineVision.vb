@@ -107,8 +107,7 @@ Partial Public Class frmMain
 
                         Dim NewtonWS As New Newton.FENROZACartService
                         NewtonWS.Url = My.Settings.NMVURL
-                        Dim NetCredential As New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
-                        NewtonWS.Credentials = NetCredential
+                        NewtonWS.Credentials = New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
 
                         ' Start time for the 30-second polling limit.
                         Dim PollStart As DateTime = Microsoft.VisualBasic.Now
@@ -287,8 +286,7 @@ Partial Public Class frmMain
         Try
             Dim NWSAPI As New Newton.FENROZACartService
             NWSAPI.Url = My.Settings.NMVURL
-            Dim NetCredential As New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
-            NWSAPI.Credentials = NetCredential
+            NWSAPI.Credentials = New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
 
             ' Vision tools are stored as "MV_" plus the numeric ID, so "MV_42" is sent as 42. A
             ' non-numeric remainder is sent as 999999.
@@ -325,8 +323,7 @@ Partial Public Class frmMain
 
             Dim NWSAPI As New Newton.FENROZACartService
             NWSAPI.Url = My.Settings.NMVURL
-            Dim NetCredential As New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
-            NWSAPI.Credentials = NetCredential
+            NWSAPI.Credentials = New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
 
             Dim ToolIDNumber As String = Tool.ToolId.Replace("MV_", "")
             ' Unlike check-in, a non-numeric ID makes CInt throw here. The error is shown in the
@@ -352,11 +349,9 @@ Partial Public Class frmMain
         Try
             Dim NWSAPI As New Newton.FENROZACartService
             NWSAPI.Url = My.Settings.NMVURL
-            Dim NetCredential As New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
-            NWSAPI.Credentials = NetCredential
+            NWSAPI.Credentials = New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
 
-            Dim results As Newton.ToolObject() = NWSAPI.checkInItems(UserID)
-            retArray = results
+            retArray = NWSAPI.checkInItems(UserID)
 
         Catch wse As Net.WebException
 
@@ -379,11 +374,9 @@ Partial Public Class frmMain
 
             Dim NWSAPI As New Newton.FENROZACartService
             NWSAPI.Url = My.Settings.NMVURL
-            Dim NetCredential As New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
-            NWSAPI.Credentials = NetCredential
+            NWSAPI.Credentials = New Net.NetworkCredential(My.Settings.NMVUID, My.Settings.NMVPW)
 
-            Dim results As Newton.ToolObject() = NWSAPI.checkOutItems(UserID, TotalCount, IDdObjects)
-            retArray = results
+            retArray = NWSAPI.checkOutItems(UserID, TotalCount, IDdObjects)
 
         Catch wse As Net.WebException
 

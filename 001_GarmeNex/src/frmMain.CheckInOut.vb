@@ -454,7 +454,7 @@ Partial Public Class frmMain
                             SysMgr.EnableRFIDReader()
                             Exit Sub
                         Else
-                            If MsgBox("There is no user associated with tag " & TagStr.ToString & ".  Would you like to Create a New User?", MsgBoxStyle.YesNo, "Create New User?") = MsgBoxResult.Yes Then
+                            If MsgBox("There is no user associated with tag " & TagStr & ".  Would you like to Create a New User?", MsgBoxStyle.YesNo, "Create New User?") = MsgBoxResult.Yes Then
 
                                 If WaitForBadge IsNot Nothing Then
                                     WaitForBadge.Visible = False

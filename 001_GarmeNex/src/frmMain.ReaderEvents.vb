@@ -602,16 +602,10 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function CreateFENROZATagID(ByVal Prefix As String) As String
 
-        Dim NewTagID As String
-        NewTagID = ""
-
-
         Dim rnd As New Random
         Dim RandomNumber As Integer = rnd.Next(10000, 99999)
 
-        NewTagID = Prefix & Format(Now(), "MMddHHmmfff") & RandomNumber.ToString
-
-        Return NewTagID
+        Return Prefix & Format(Now(), "MMddHHmmfff") & RandomNumber.ToString
 
     End Function
     Private Sub btnCancelDetails_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelDetails.Click

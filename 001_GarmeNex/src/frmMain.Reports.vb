@@ -400,9 +400,7 @@ Partial Public Class frmMain
     ''' them. Title is inserted without encoding, so only fixed captions should be passed.
     ''' </summary>
     Private Function GetHTMLHeading(Title As String) As String
-        Dim tmp As String
-
-        tmp = "<!DOCTYPE html PUBLIC -//W3C//DTD XHTML 1.1//EN " & _
+        Return "<!DOCTYPE html PUBLIC -//W3C//DTD XHTML 1.1//EN " & _
                     "http://www.w3.org/TR/xhtml11/DTD/xhtml11.dtd>" & _
                         "<html><head><title>" & Title & "</title><style type=""text/css"">" & _
                             "h1 {font-size:40px;} " & _
@@ -411,9 +409,6 @@ Partial Public Class frmMain
                         "p {font-size:14px;} " & _
                         "table.stat th, table.stat td {font-size : 77%;font-family : ""Myriad Web"",Verdana,Helvetica,Arial,sans-serif;background : #efe none; color : #630; }" & _
                         "</style></head>"
-
-
-        Return tmp
 
     End Function
 
