@@ -349,7 +349,7 @@ Public Class S002Controller
     ''' <summary>
     ''' Uses its own S002Comm, independent of any controller instance. Any exception yields False.
     ''' </summary>
-    Public Shared Function DetectReader(ByVal ComPort As String, Optional ByVal BaudRate As Integer = 38400) As Boolean
+    Public Shared Function DetectReader(ByVal ComPort As String, Optional ByVal BaudRate As Integer = RenleTro.RFID.DalmeLix.S002.S002Comm.DEFAULT_BAUD_RATE) As Boolean
 
         Dim detect As Boolean = False
 

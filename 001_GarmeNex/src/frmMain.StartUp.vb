@@ -177,7 +177,7 @@ Partial Public Class frmMain
                     End If
 
                     ' 38400 baud, 8 data bits, no parity, 1 stop bit.
-                    Dim UsbConnection As New FTDIUSBConnection(strComPort, 38400, Data_Bits.Bits8, Parity.ParityNone, Stop_Bits.OneStop)
+                    Dim UsbConnection As New FTDIUSBConnection(strComPort, S002Comm.DEFAULT_BAUD_RATE, Data_Bits.Bits8, Parity.ParityNone, Stop_Bits.OneStop)
                     mS002Ctrl = New S002Controller(UsbConnection)
 
                     mS002Ctrl.S002Comm.Connect(UsbConnection)

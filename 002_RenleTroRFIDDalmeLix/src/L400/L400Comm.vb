@@ -1511,7 +1511,7 @@ Namespace L400
                                 Case 0
                                     'This is a pure ISO15693 error
                                     mISOError = CType(CType(TmpEvent.TagInfo And &HFF, Byte), ISO15693.ErrorId)
-                                    If mISOError = 0 Then
+                                    If mISOError = ISO15693.ErrorId.NoError Then
                                         mError = StatusCodes.OKAY
                                         ISO15693WriteSingleBlock = True
                                     End If
@@ -1571,7 +1571,7 @@ Namespace L400
                                 Case 0
                                     'This is a pure ISO15693 error
                                     mISOError = CType(CType(TmpEvent.TagInfo And &HFF, Byte), ISO15693.ErrorId)
-                                    If mISOError = 0 Then
+                                    If mISOError = ISO15693.ErrorId.NoError Then
                                         ISO15693WriteMultipleBlocks = True
 
                                     Else
@@ -1629,7 +1629,7 @@ Namespace L400
                                 Case 0
                                     'This is a pure ISO15693 error
                                     mISOError = CType(CType(TmpEvent.TagInfo And &HFF, Byte), ISO15693.ErrorId)
-                                    If mISOError = 0 Then
+                                    If mISOError = ISO15693.ErrorId.NoError Then
                                         ' Data is filled only when the tag reports ISO error 0. On
                                         ' every other path it keeps whatever the caller passed in.
                                         TmpEvent.GetTagData(Data)
@@ -1682,10 +1682,10 @@ Namespace L400
             ' form sends 0 and no UID, so the UID value 0 passed by the public overload is never
             ' sent.
             If WithUID Then
-                Cmd.AppendData(CByte(2))
+                Cmd.AppendData(CType(AddressMode.AddressedCommand, Byte))
                 Cmd.AppendData(UID)
             Else
-                Cmd.AppendData(CByte(0))
+                Cmd.AppendData(CType(AddressMode.NoAddressing, Byte))
             End If
             Dim Rsp As L400Response = Nothing
             If TxCmdRxRsp(Cmd, Rsp) Then

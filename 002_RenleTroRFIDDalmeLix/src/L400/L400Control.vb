@@ -365,10 +365,10 @@ Public Class L400Control
         If UseUSB Then
             ' Over USB the reader is a serial port: the first port that answers as an L400 is used.
             For Each Port As String In System.IO.Ports.SerialPort.GetPortNames()
-                If DetectReader(Port) Then mL400.ConnectSerial(Port, 115200) : Exit For
+                If DetectReader(Port) Then mL400.ConnectSerial(Port, L400Comm.DEFAULT_BAUD_RATE) : Exit For
             Next
         Else
-            mL400.ConnectEthernet(mIPAddress, 4000)
+            mL400.ConnectEthernet(mIPAddress, L400Comm.DEFAULT_TCP_IP_PORT)
         End If
         If mL400.IsConnected = False Then
             'Log the error
@@ -528,7 +528,7 @@ Public Class L400Control
     ''' <summary>
     ''' Detect if an L400 reader is connected to the specified serial port
     ''' </summary>
-    Public Shared Function DetectReader(ByVal ComPort As String, Optional ByVal BaudRate As Integer = 115200) As Boolean
+    Public Shared Function DetectReader(ByVal ComPort As String, Optional ByVal BaudRate As Integer = L400Comm.DEFAULT_BAUD_RATE) As Boolean
         ' This uses its own serial connection, independent of any instance. Any exception gives
         ' False.
         Dim Result As Boolean = False

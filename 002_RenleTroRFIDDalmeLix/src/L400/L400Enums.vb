@@ -192,7 +192,7 @@ Namespace L400
 
     ''' <summary>
     ''' The mode byte of the ISO15693 block commands; an addressed command carries the 8-byte UID
-    ''' after it. The values match the bytes SLIWriteEAS writes by hand.
+    ''' after it. SLIWriteEAS sends the same values.
     ''' </summary>
     Public Enum AddressMode As Byte
         NoAddressing = 0

@@ -511,10 +511,10 @@ Namespace Px
                     ' 250 and 251 match "Login Failed!" and "Clear Access Rights Failed!" in
                     ' ErrorMsg. They replace the code TxCmdRxRsp stored, so the reader's own error
                     ' for the failed step is no longer visible.
-                    mError = 251
+                    mError = ErrorId.ClearAccessRightsFailed
                 End If
             Else
-                mError = 250
+                mError = ErrorId.LoginFailed
             End If
         End Function
 

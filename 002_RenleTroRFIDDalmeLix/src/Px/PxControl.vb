@@ -515,7 +515,7 @@ Namespace Px
             Dim Result As Boolean = False
 
             'connect to the reader and turn on RF
-            If mComPort Is Nothing Then mP101.ConnectEthernet(mIPAddress, mIPPort) Else mP101.Connect(mComPort, 38400)
+            If mComPort Is Nothing Then mP101.ConnectEthernet(mIPAddress, mIPPort) Else mP101.Connect(mComPort, PxComm.DEFAULT_BAUD_RATE)
             Result = mP101.UpdateReaderInfo
             If Result = True Then
                 RaiseEvent ReaderInformationChange(Me, mP101.ReaderIdentification & " : " & mP101.FirmWareVersion)
@@ -551,7 +551,7 @@ Namespace Px
                     ok = mP101.ISOInventory(Tags)
                     If ok = False Then
                         'if we couldn't get any tags and have and we aren't getting error None, disconnect
-                        If mP101.LastStatusCode <> 0 Then
+                        If mP101.LastStatusCode <> SRAD_ERROR.NONE Then
                             RaiseEvent StatusChange(Me, ReaderTask.Errored)
                             mIsConnected = False
                         End If
@@ -581,7 +581,7 @@ Namespace Px
                 ok = mP101.C270Inventory(Tags)
                 If ok = False Then
                     'if we couldn't get any tags and have and we aren't getting error None, disconnect
-                    If mP101.LastStatusCode <> 0 Then
+                    If mP101.LastStatusCode <> SRAD_ERROR.NONE Then
                         RaiseEvent StatusChange(Me, ReaderTask.Errored)
                         mIsConnected = False
                     End If
@@ -607,7 +607,7 @@ Namespace Px
                 ok = mP101.ISOInventory(Tags)
                 If ok = False Then
                     'if we couldn't get any tags and have and we aren't getting error None, disconnect
-                    If mP101.LastStatusCode <> 0 Then
+                    If mP101.LastStatusCode <> SRAD_ERROR.NONE Then
                         RaiseEvent StatusChange(Me, ReaderTask.Errored)
                         mIsConnected = False
                     End If

@@ -720,12 +720,12 @@ Public Class S002Comm
 
             If Not Success Then
                 ' The value 251 matches &HFB in ErrorMsg, "Clear Access Rights Failed!".
-                mError = 251  'C240ClearAccessRights Write to Block 0 Page 1 Failed
+                mError = ErrorId.CLEAR_ACCESS_RIGHT  'C240ClearAccessRights Write to Block 0 Page 1 Failed
             End If
 
         Else
             ' The value 250 matches &HFA in ErrorMsg, "Login Failed!".
-            mError = 250 'C240ClearAccessRights Login Failed
+            mError = ErrorId.NO_ACCESS_RIGHT 'C240ClearAccessRights Login Failed
         End If
 
         Return Success
@@ -820,7 +820,7 @@ Public Class S002Comm
 
                 ' The first byte of the reply item is the reader's ISO status. Only a status of
                 ' zero is parsed, starting at offset 1; any other status is stored in mError.
-                If SRADResponse.Data(0)(0) = 0 Then
+                If SRADResponse.Data(0)(0) = S002ISO15693Errors.NoError Then
                     Response = ISO15693Response.TryParse(SRADResponse.Data(0), 1, SRADResponse.Data(0).Length - 1)
                     Success = True
                 Else

@@ -9,18 +9,18 @@ Namespace S002
     Private Const COMMAND_FRAME_TYPE As StxE2FrameType = StxE2FrameType.NOTADDRESSED
 
     Public Sub New(ByVal CmdId As CommandId)
-      MyBase.New(CByte(&HE))
+      MyBase.New(COMMAND_FRAME_TYPE)
       Me.CmdId = CmdId
     End Sub
 
     Public Sub New(ByVal CmdId As CommandId, ByVal Data() As Byte)
-      MyBase.New(CByte(&HE))
+      MyBase.New(COMMAND_FRAME_TYPE)
       Me.CmdId = CmdId
       SetData(Data)
     End Sub
 
     Public Sub New(ByVal CmdId As CommandId, ByVal Data As List(Of Byte()))
-      MyBase.New(CByte(&HE))
+      MyBase.New(COMMAND_FRAME_TYPE)
       Me.CmdId = CmdId
       ' Each array is kept as a separate entry. ToString prints the entries back to back with no
       ' separator between arrays.

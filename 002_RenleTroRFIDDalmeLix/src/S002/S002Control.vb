@@ -285,7 +285,7 @@ Namespace S002
       Dim Status(7) As Boolean
 
       ' Initialize
-      mS002.Connect(mComPort, 38400)
+      mS002.Connect(mComPort, S002Comm.DEFAULT_BAUD_RATE)
       Ok = mS002.UpdateReaderInfo()
       If Ok Then
         RaiseEvent ReaderInformationChange(Me, mS002.FirmWareVersion)
@@ -376,7 +376,7 @@ Namespace S002
     ''' Uses its own S002Comm on the given port, separate from any running control. Exceptions are
     ''' swallowed and reported as False.
     ''' </summary>
-    Public Shared Function DetectReader(ByVal ComPort As String, Optional ByVal BaudRate As Integer = 38400) As Boolean
+    Public Shared Function DetectReader(ByVal ComPort As String, Optional ByVal BaudRate As Integer = S002Comm.DEFAULT_BAUD_RATE) As Boolean
       Dim Result As Boolean = False
       Dim S002 As New S002Comm
 
@@ -410,7 +410,7 @@ Namespace S002
     ''' <summary>
     ''' Attempt to take a Series D2 reader out of stand-alone mode
     ''' </summary>
-    Public Shared Function TakeOutofStandaloneMode(ByVal ComPort As String, Optional ByVal BaudRate As Integer = 38400) As Boolean
+    Public Shared Function TakeOutofStandaloneMode(ByVal ComPort As String, Optional ByVal BaudRate As Integer = S002Comm.DEFAULT_BAUD_RATE) As Boolean
       Dim Result As Boolean = False
       Dim S002 As S002Comm
       Dim SerCon As SerialConnection

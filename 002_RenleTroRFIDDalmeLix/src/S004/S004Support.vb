@@ -81,12 +81,12 @@ End Module
         Const COMMAND_FRAME_TYPE As StxE2FrameType = StxE2FrameType.FASTMODE
 
         Public Sub New(CmdId As CommandId)
-            MyBase.New(StxE2FrameType.FASTMODE)
+            MyBase.New(COMMAND_FRAME_TYPE)
             Me.CmdId = CmdId
         End Sub
 
         Public Sub New(CmdId As CommandId, Data() As Byte)
-            MyBase.New(StxE2FrameType.FASTMODE)
+            MyBase.New(COMMAND_FRAME_TYPE)
             Me.CmdId = CmdId
             Me.SetData(Data)
         End Sub
@@ -95,7 +95,7 @@ End Module
         ''' The chunks go into the empty list the frame starts with, added by reference.
         ''' </summary>
         Public Sub New(CmdId As CommandId, Data As List(Of Byte()))
-            MyBase.New(StxE2FrameType.FASTMODE)
+            MyBase.New(COMMAND_FRAME_TYPE)
             Me.CmdId = CmdId
             mData.AddRange(Data)
         End Sub
