@@ -184,7 +184,7 @@ Public Class S002Controller
 #Region "Public Functions"
 
 
-    Property COMPort() As String
+    Property ComPort() As String
         Get
             Return mComPort
         End Get
@@ -243,7 +243,7 @@ Public Class S002Controller
 
         If status Then
             'Update firmware information
-            RaiseEvent ReaderInformationChange(Me, mS002.FirmWareVersion)
+            RaiseEvent ReaderInformationChange(Me, mS002.FirmwareVersion)
         End If
 
         If status Then status = mS002.TurnRFOn(False)

@@ -282,17 +282,17 @@ Public Class StxE2Frame
     End Function
 
     Public Overrides Function ToString() As String
-        Dim strBuilder As String = Nothing
+        Dim Text As String = Nothing
 
         Select Case CType(Me.mHeader, StxE2FrameType)
             Case StxE2FrameType.STANDARD, StxE2FrameType.NOTSECURED
-                strBuilder = String.Format("{0:X2}h, {1:X2}h {2:X2}h, {3:X2}h : ", Me.mHeader, Me.mAdrs, Me.FrameId, Me.DataLen)
+                Text = String.Format("{0:X2}h, {1:X2}h {2:X2}h, {3:X2}h : ", Me.mHeader, Me.mAdrs, Me.FrameId, Me.DataLen)
 
             Case StxE2FrameType.NOTADDRESSED, StxE2FrameType.FASTMODE
-                strBuilder = String.Format("{0:X2}h, {1:X2}h {2:X2}h : ", Me.mHeader, Me.FrameId, Me.DataLen)
+                Text = String.Format("{0:X2}h, {1:X2}h {2:X2}h : ", Me.mHeader, Me.FrameId, Me.DataLen)
 
             Case Else
-                strBuilder = String.Format("{0:X2}h, {1:X2}h {2:X2}h, {3:X2}h : ", Me.mHeader, Me.mAdrs, Me.FrameId, Me.DataLen)
+                Text = String.Format("{0:X2}h, {1:X2}h {2:X2}h, {3:X2}h : ", Me.mHeader, Me.mAdrs, Me.FrameId, Me.DataLen)
 
         End Select
 
@@ -300,16 +300,16 @@ Public Class StxE2Frame
             If Me.mData.Count > 1 Then
 
                 For Each Bytes As Byte() In Me.mData
-                    strBuilder &= RenleTro.Utility.ArrayEx.AsString(Bytes, "X2", " ") & "; "
+                    Text &= RenleTro.Utility.ArrayEx.AsString(Bytes, "X2", " ") & "; "
                 Next
 
             ElseIf Me.mData.Count = 1 Then
-                strBuilder &= RenleTro.Utility.ArrayEx.AsString(Me.mData(0), "X2", " ")
+                Text &= RenleTro.Utility.ArrayEx.AsString(Me.mData(0), "X2", " ")
 
             End If
         End If
 
-        Return strBuilder
+        Return Text
 
     End Function
 
@@ -393,10 +393,9 @@ Public Class StxE2Frame
         If Bytes.Length < frame.MinimumFrameLength Then Return Nothing
 
         Dim Index As Integer = 1
-        Dim Adrs As Integer
+        Dim LengthByte As Integer
         Dim PayloadLen As Integer
         Dim FrameLen As Integer
-        Dim i As Integer
 
         Select Case frame.FrameType
             Case StxE2FrameType.STANDARD, StxE2FrameType.NOTSECURED
@@ -410,15 +409,14 @@ Public Class StxE2Frame
         frame.FrameId = Bytes(Index)
         Index += 1
 
-        ' The byte read into Adrs is the length field: FFh marks a variable-length payload, and
+        ' The byte read into LengthByte is the length field: FFh marks a variable-length payload, and
         ' any other value is the count of data bytes.
-        Adrs = Bytes(Index)
+        LengthByte = Bytes(Index)
         Index += 1
 
-        If Adrs = &HFF Then
+        If LengthByte = &HFF Then
             frame.IsVariableLength = True
 
-            i = Index
             PayloadLen = 0
             Dim found As Boolean = False
             Dim lpayload As List(Of Byte()) = New List(Of Byte())()
@@ -461,9 +459,9 @@ Public Class StxE2Frame
 
             ' The data plus any trailing CRC must already be in the buffer. A STANDARD frame with
             ' length 3 needs 6 + 3 = 9 bytes.
-            If Adrs > Bytes.Length - frame.MinimumFrameLength Then Return Nothing
+            If LengthByte > Bytes.Length - frame.MinimumFrameLength Then Return Nothing
             ' For STANDARD and NOTADDRESSED frames, the CRC bytes after the data are not stored.
-            frame.SetData(Bytes, Index, Adrs)
+            frame.SetData(Bytes, Index, LengthByte)
 
         End If
 

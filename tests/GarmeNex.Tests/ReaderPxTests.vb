@@ -25,12 +25,12 @@ Public Class ReaderPxTests
             Dim Reader As PxComm = Connect(Sim)
             Assert.True(Reader.IsConnected)
             Assert.Equal("LF12041", Reader.ReaderIdentification)
-            Assert.Equal("2.1", Reader.FirmWareVersion)
+            Assert.Equal("2.1", Reader.FirmwareVersion)
 
             Dim Level, State As Byte
             Dim Text As String = Nothing
             Assert.True(Reader.PowerSupplyLevel(Level))
-            Assert.True(Reader.getStandAloneSettings(1, Text))
+            Assert.True(Reader.GetStandAloneSettings(1, Text))
             Assert.Equal("0", Text)
             Assert.True(Reader.SetIO(True))
             Assert.True(Reader.GetIO(State))

@@ -28,7 +28,7 @@ Public Class ReaderS002Tests
         Using Sim As New ReaderSimProcess("s002", TAGS)
             Dim Reader As S002Comm = Connect(Sim)
             Assert.True(Reader.IsConnected)
-            Assert.Equal("2.1.2", Reader.FirmWareVersion)
+            Assert.Equal("2.1.2", Reader.FirmwareVersion)
             Assert.Equal("LF10149", Reader.ReaderIdentification)
 
             ' RF off: the reader refuses tag commands.

@@ -24,7 +24,7 @@ Public Class ReaderS004Tests
             Dim Reader As S004Comm = Connect(Sim)
             Assert.True(Reader.IsConnected)
             Assert.Equal("S004SIM", Reader.ReaderIdentification)
-            Assert.Equal("2.1", Reader.FirmWareVersion)
+            Assert.Equal("2.1", Reader.FirmwareVersion)
 
             Dim Type As TagType
             Assert.False(Reader.DetectChipType(DetectionMode.DoNotReadID, Type))

@@ -8,7 +8,7 @@ Public Class ChannelStatus
     Public DetuningWarning As Boolean
     Public AmplifierVoltage_mV As UInt16
     Public AmplifierCurrent_mA As UInt16
-    Public AmpPowerCunsumptionWarning As Boolean
+    Public AmpPowerConsumptionWarning As Boolean
     Public NoiseLevelI As Byte
     Public NoiseLevelQ As Byte
     Public ReadCount As UInt32
@@ -50,7 +50,7 @@ Public Class ChannelStatus
         If (StatusMask And &H4) <> 0 Then
             NewChannelStatus.AmplifierVoltage_mV = Rsp.ParseUInt16(Pointer)
             NewChannelStatus.AmplifierCurrent_mA = Rsp.ParseUInt16(Pointer)
-            NewChannelStatus.AmpPowerCunsumptionWarning = Rsp.ParseBoolean(Pointer)
+            NewChannelStatus.AmpPowerConsumptionWarning = Rsp.ParseBoolean(Pointer)
         End If
 
         If (StatusMask And &H8) <> 0 Then

@@ -1506,7 +1506,7 @@ Namespace L400
                             ' TagInfo holds the error type in its high byte. For type 0, the low
                             ' byte holds the ISO15693 error id. TagInfo = &H0000 is success.
                             ' &H0100 is type 1, which fails without touching mISOError.
-                            Dim ErrorType As UInt16 = CType(TmpEvent.TagInfo >> 8, UInt16)
+                            Dim ErrorType As UInt16 = TmpEvent.TagInfo >> 8
                             Select Case ErrorType
                                 Case 0
                                     'This is a pure ISO15693 error
@@ -1566,7 +1566,7 @@ Namespace L400
                             ' mError is not set to ISO15693Error, so LastStatusCode stays OKAY
                             ' after a tag-level failure. For type 0, LastISO15693ErrorCode holds
                             ' the tag's result.
-                            Dim ErrorType As UInt16 = CType(TmpEvent.TagInfo >> 8, UInt16)
+                            Dim ErrorType As UInt16 = TmpEvent.TagInfo >> 8
                             Select Case ErrorType
                                 Case 0
                                     'This is a pure ISO15693 error
@@ -1624,7 +1624,7 @@ Namespace L400
                         ' The read data arrives in the TagRead event, not in the command reply,
                         ' which must be empty.
                         If TmpEvent.EventType = TagEventType.TagRead Then
-                            Dim ErrorType As UInt16 = CType(TmpEvent.TagInfo >> 8, UInt16)
+                            Dim ErrorType As UInt16 = TmpEvent.TagInfo >> 8
                             Select Case ErrorType
                                 Case 0
                                     'This is a pure ISO15693 error

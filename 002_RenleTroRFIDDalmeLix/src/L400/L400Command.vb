@@ -47,7 +47,7 @@ Namespace L400
                 ' This check runs in every constructor that takes an id, so an out-of-range
                 ' command can never be built.
                 If value > &H7FFF Then
-                    Throw New System.ArgumentOutOfRangeException("CmdId", CType(value, Object), "CmdId must be between 0000h and 7FFFh")
+                    Throw New System.ArgumentOutOfRangeException("CmdId", value, "CmdId must be between 0000h and 7FFFh")
                 End If
                 mPayloadId = value
             End Set

@@ -19,7 +19,6 @@ Public Class L400Control
         mL400Tasks = New Queue(Of ThreadTask)()
         mRFConfig = New RFConfiguration()
         mMuxConfig = Nothing
-        mL400Tasks = New Queue(Of ThreadTask)()
         mAutoScanEvent = New ManualResetEvent(False)
         mCommandQueue = New BlockingQueue(Of ControlCommands)(5)
         ' This event starts unset. While auto scanning it is set, so the WaitAny in ThreadMain
@@ -532,11 +531,11 @@ Public Class L400Control
         ' This uses its own serial connection, independent of any instance. Any exception gives
         ' False.
         Dim Result As Boolean = False
-        Dim LCD As New L400Comm
+        Dim Probe As New L400Comm
         Try
-            LCD.ConnectSerial(ComPort, BaudRate)
-            If LCD.IsConnected Then
-                If LCD.SystemGetInformation() Then
+            Probe.ConnectSerial(ComPort, BaudRate)
+            If Probe.IsConnected Then
+                If Probe.SystemGetInformation() Then
                     Result = True
                 Else
                     Result = False
@@ -544,11 +543,11 @@ Public Class L400Control
             Else
                 Result = False
             End If
-            LCD.Disconnect()
-            LCD = Nothing
+            Probe.Disconnect()
+            Probe = Nothing
         Catch ex As Exception
             Result = False
-            If LCD IsNot Nothing Then LCD.Disconnect()
+            If Probe IsNot Nothing Then Probe.Disconnect()
         End Try
         Return Result
     End Function

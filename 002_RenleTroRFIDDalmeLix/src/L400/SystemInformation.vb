@@ -42,15 +42,15 @@ Public Class SystemInformation
         Dim NewSystemInfo As New SystemInformation
         Dim Pointer As Integer = 0
 
-        NewSystemInfo.HardwareReference = CStr(Rsp.ParseString(Pointer))
+        NewSystemInfo.HardwareReference = Rsp.ParseString(Pointer)
         NewSystemInfo.HardwareVersion = Rsp.ParseVersionShort(Pointer).AsString("D", ".")
-        NewSystemInfo.FirmwareReference = CStr(Rsp.ParseString(Pointer))
+        NewSystemInfo.FirmwareReference = Rsp.ParseString(Pointer)
         NewSystemInfo.FirmwareVersion = Rsp.ParseVersionLong(Pointer).AsString("D", ".")
-        NewSystemInfo.ReaderName = CStr(Rsp.ParseString(Pointer))
-        NewSystemInfo.ReaderDescription = CStr(Rsp.ParseString(Pointer))
-        NewSystemInfo.ReaderLocation = CStr(Rsp.ParseString(Pointer))
-        NewSystemInfo.ContactEmailAddress = CStr(Rsp.ParseString(Pointer))
-        NewSystemInfo.ReaderUptimeSeconds = CUInt(Rsp.ParseUInt32(Pointer))
+        NewSystemInfo.ReaderName = Rsp.ParseString(Pointer)
+        NewSystemInfo.ReaderDescription = Rsp.ParseString(Pointer)
+        NewSystemInfo.ReaderLocation = Rsp.ParseString(Pointer)
+        NewSystemInfo.ContactEmailAddress = Rsp.ParseString(Pointer)
+        NewSystemInfo.ReaderUptimeSeconds = Rsp.ParseUInt32(Pointer)
 
         Return NewSystemInfo
     End Function

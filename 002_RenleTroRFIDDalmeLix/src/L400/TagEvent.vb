@@ -141,16 +141,12 @@ Public Class TagEvent
     ''' "0AFF". Other types, and so ToString, give an empty string.
     ''' </summary>
     Public Function DecodeTagId() As String
-        Dim Result As String = ""
-        Dim bytestring As String
-
         Select Case mTagType
             Case TagType.ISO15693, TagType.C270
-                bytestring = BitConverter.ToString(mTagData)
-                Return bytestring.Replace("-", "")
+                Return BitConverter.ToString(mTagData).Replace("-", "")
         End Select
 
-        Return Result
+        Return ""
     End Function
 
     ''' <summary>
@@ -158,12 +154,11 @@ Public Class TagEvent
     ''' Other types give an empty string.
     ''' </summary>
     Public Function DecodeTagData() As String
-        Dim Result As String = ""
         Select Case mTagType
             Case TagType.C370
                 Return System.Text.Encoding.ASCII.GetString(mTagData, 8, mTagData.Length - 8)
         End Select
-        Return Result
+        Return ""
     End Function
 
 End Class

@@ -202,7 +202,7 @@ Namespace Px
             Return Result
         End Function
 
-        Public Function getStandAloneSettings(ByVal Parameter As Byte, ByRef Value As String) As Boolean
+        Public Function GetStandAloneSettings(ByVal Parameter As Byte, ByRef Value As String) As Boolean
             Dim Result As Boolean = False
             Dim Cmd As New PxCommand(CommandId.STANDALONE_SETTINGS)
             Dim Rsp As PxResponse = Nothing
@@ -290,13 +290,13 @@ Namespace Px
             Return Result
         End Function
 
-        Public Function SetIO(ByVal OutPutState As Boolean) As Boolean
+        Public Function SetIO(ByVal OutputState As Boolean) As Boolean
             Dim Result As Boolean = False
             Dim Cmd As New PxCommand(CommandId.IO)
             Dim Rsp As PxResponse = Nothing
             Dim tmpWriter As New NSN.Utility.ByteWriter(False)
 
-            tmpWriter.Write(OutPutState)
+            tmpWriter.Write(OutputState)
             Cmd.SetData(tmpWriter.Data)
 
             ' Send/receive
@@ -616,7 +616,7 @@ Namespace Px
                         If (bytes(0) And &HF) = 0 Then
                             Dim ti As New ISO.TagInfo
                             ti.InformationFlag = CType(bytes(1), ISO.InfoFlag)
-                            ti.DSFID = CByte(bytes(2))
+                            ti.DSFID = bytes(2)
                             ' BitConverter uses the machine byte order. On a little-endian host,
                             ' the first UID byte received becomes the least significant byte of
                             ' the ULong.
@@ -690,7 +690,7 @@ Namespace Px
             Return Result
         End Function
 
-        ' [BlockStatus](NumberofBlocks)  []byte{&H00 = Write, &H01-Reserve, &H02-Locked}
+        ' [BlockStatus](NumberOfBlocks)  []byte{&H00 = Write, &H01-Reserve, &H02-Locked}
         ' Invoke ISOCmdExec
         Public Function ISOGetMultipleBlockSecurityStatus(
             ByVal UID As ULong,
@@ -1280,7 +1280,7 @@ Namespace Px
         Private Function ISOWriteMultipleBlocks(
             ByVal UID As ULong,
             ByVal FirstBlockNumber As Byte,
-            ByVal NumberofBlocks As Byte,
+            ByVal NumberOfBlocks As Byte,
             ByVal BlockData() As Byte,
             ByVal WriteOptionFlag As Boolean,
             ByVal BlockSize As Byte
@@ -1300,7 +1300,7 @@ Namespace Px
             Dim tmpWriter As New NSN.Utility.ByteWriter(True)
             tmpWriter.Write(UID)
             tmpWriter.Write(FirstBlockNumber)
-            tmpWriter.Write(CByte(NumberofBlocks - 1))
+            tmpWriter.Write(CByte(NumberOfBlocks - 1))
             tmpWriter.Write(BlockData)
             ISOCmd.SetData(tmpWriter.Data)
 
@@ -1327,11 +1327,11 @@ Namespace Px
             BlockData = Nothing
 
             Dim MaxBlockRead As Integer
-            Dim MaxDataRead As Integer
+            Dim LastBlock As Integer
             Dim DestBlockIndex As Integer
             Dim TempBlockData() As Byte
             Dim tmpSingleTagBuffer() As Byte
-            Dim tmpBytesToRead As Integer
+            Dim BlocksToReadNow As Integer
             Dim tmpStartingDataIndex As Integer
 
             ' Blocks per request: 72 \ 4 = 18 for 4-byte blocks, which keeps every request under
@@ -1343,17 +1343,17 @@ Namespace Px
             ReDim TempBlockData((BlocksToRead * BlockSize) - 1)
             ' StartBlock + BlocksToRead is also summed as Byte before the - 1, so it must not
             ' exceed 255.
-            MaxDataRead = StartBlock + BlocksToRead - 1
+            LastBlock = StartBlock + BlocksToRead - 1
             ' Example: StartBlock 10 with 40 blocks of 4 bytes gives requests for blocks 10-27,
-            ' 28-45 and 46-49 (18, 18 and 4 blocks). tmpBytesToRead counts blocks, not bytes. With
+            ' 28-45 and 46-49 (18, 18 and 4 blocks). With
             ' BlocksToRead 0 the loop never runs, and an empty array is returned with True.
-            For DestBlockIndex = StartBlock To MaxDataRead Step MaxBlockRead
-                tmpBytesToRead = MaxBlockRead
-                If DestBlockIndex + MaxBlockRead - 1 > MaxDataRead Then
-                    tmpBytesToRead = MaxDataRead - DestBlockIndex + 1
+            For DestBlockIndex = StartBlock To LastBlock Step MaxBlockRead
+                BlocksToReadNow = MaxBlockRead
+                If DestBlockIndex + MaxBlockRead - 1 > LastBlock Then
+                    BlocksToReadNow = LastBlock - DestBlockIndex + 1
                 End If
-                ReDim tmpSingleTagBuffer((tmpBytesToRead * BlockSize) - 1)
-                If Not ISOReadMultipleBlocks(UID, CByte(DestBlockIndex), CByte(tmpBytesToRead), tmpSingleTagBuffer, BlockSize) Then
+                ReDim tmpSingleTagBuffer((BlocksToReadNow * BlockSize) - 1)
+                If Not ISOReadMultipleBlocks(UID, CByte(DestBlockIndex), CByte(BlocksToReadNow), tmpSingleTagBuffer, BlockSize) Then
                     Return False
                 End If
                 ' Each chunk lands at (first block of chunk - StartBlock) × BlockSize; the chunk
@@ -1377,23 +1377,23 @@ Namespace Px
             BlockData = Nothing
 
             Dim MaxBlockRead As Integer
-            Dim MaxDataRead As Integer
+            Dim LastBlock As Integer
             Dim DestBlockIndex As Integer
             Dim TempBlockData() As Byte
             Dim tmpSingleTagBuffer() As Byte
-            Dim tmpBytesToRead As Integer
+            Dim BlocksToReadNow As Integer
             Dim tmpStartingDataIndex As Integer
 
             MaxBlockRead = ((72 \ BlockSize))
             ReDim TempBlockData((BlocksToRead * BlockSize) - 1)
-            MaxDataRead = StartBlock + BlocksToRead - 1
-            For DestBlockIndex = StartBlock To MaxDataRead Step MaxBlockRead
-                tmpBytesToRead = MaxBlockRead
-                If DestBlockIndex + MaxBlockRead - 1 > MaxDataRead Then
-                    tmpBytesToRead = MaxDataRead - DestBlockIndex + 1
+            LastBlock = StartBlock + BlocksToRead - 1
+            For DestBlockIndex = StartBlock To LastBlock Step MaxBlockRead
+                BlocksToReadNow = MaxBlockRead
+                If DestBlockIndex + MaxBlockRead - 1 > LastBlock Then
+                    BlocksToReadNow = LastBlock - DestBlockIndex + 1
                 End If
-                ReDim tmpSingleTagBuffer((tmpBytesToRead * BlockSize) - 1)
-                If Not ISOReadMultipleBlocks(CByte(DestBlockIndex), CByte(tmpBytesToRead), tmpSingleTagBuffer, BlockSize) Then
+                ReDim tmpSingleTagBuffer((BlocksToReadNow * BlockSize) - 1)
+                If Not ISOReadMultipleBlocks(CByte(DestBlockIndex), CByte(BlocksToReadNow), tmpSingleTagBuffer, BlockSize) Then
                     Return False
                 End If
                 tmpStartingDataIndex = (DestBlockIndex - StartBlock) * BlockSize
@@ -1415,7 +1415,7 @@ Namespace Px
             ' written leaves those blocks changed on the tag. BlockData is first padded with zeros
             ' or truncated to BlocksToWrite × BlockSize; because it is passed ByVal, the caller's
             ' array is not resized.
-            Dim tmpBytes2Write As Integer = 0
+            Dim BytesWritten As Integer = 0
             Dim tmpSingleTagBuffer(BlockSize - 1) As Byte
 
             ' Set
@@ -1427,8 +1427,8 @@ Namespace Px
             For Block As Integer = StartBlock To StartBlock + BlocksToWrite
 
                 ' Assign
-                Array.Copy(BlockData, tmpBytes2Write, tmpSingleTagBuffer, 0, BlockSize)
-                tmpBytes2Write += BlockSize
+                Array.Copy(BlockData, BytesWritten, tmpSingleTagBuffer, 0, BlockSize)
+                BytesWritten += BlockSize
 
                 ' Write
                 If Not ISOWriteSingleBlock(CByte(Block), tmpSingleTagBuffer, BlockSize, WriteOptionFlag) Then
@@ -1436,7 +1436,7 @@ Namespace Px
                 End If
 
                 ' Done?
-                If tmpBytes2Write >= BlocksToWrite * BlockSize Then
+                If BytesWritten >= BlocksToWrite * BlockSize Then
                     Exit For
                 End If
             Next
@@ -1454,7 +1454,7 @@ Namespace Px
          ) As Boolean
             ' UID variant of the buffer write; the same padding, loop end and partial-write
             ' behaviour apply.
-            Dim tmpBytes2Write As Integer = 0
+            Dim BytesWritten As Integer = 0
             Dim tmpSingleTagBuffer(BlockSize - 1) As Byte
 
             ' Set
@@ -1463,8 +1463,8 @@ Namespace Px
             For Block As Integer = StartBlock To StartBlock + BlocksToWrite
 
                 ' Assign
-                Array.Copy(BlockData, tmpBytes2Write, tmpSingleTagBuffer, 0, BlockSize)
-                tmpBytes2Write += BlockSize
+                Array.Copy(BlockData, BytesWritten, tmpSingleTagBuffer, 0, BlockSize)
+                BytesWritten += BlockSize
 
                 ' Write
                 If Not ISOWriteSingleBlock(UID, CByte(Block), tmpSingleTagBuffer, BlockSize, WriteOptionFlag) Then
@@ -1472,7 +1472,7 @@ Namespace Px
                 End If
 
                 ' Done?
-                If tmpBytes2Write >= BlocksToWrite * BlockSize Then
+                If BytesWritten >= BlocksToWrite * BlockSize Then
                     Exit For
                 End If
             Next
@@ -1982,7 +1982,7 @@ Namespace Px
             End Get
         End Property
 
-        Public ReadOnly Property FirmWareVersion() As String
+        Public ReadOnly Property FirmwareVersion() As String
             Get
                 ' Identity fields are shown only while IsConnected. Since that requires a
                 ' successful identity read, Version is never Nothing here.
@@ -2156,13 +2156,13 @@ Namespace Px
                             If CByte(Rsp.ErrId) = Cmd.FrameId Then
 
                                 ' Done
-                                mError = CType(SRAD_ERROR.NONE, Integer)
+                                mError = SRAD_ERROR.NONE
                                 Result = True
 
                             Else
 
                                 ' Desynchronized (Rx, got a response which is not from our Tx?!?)
-                                mError = CType(SRAD_ERROR.FRAME_DESYNCHRO, Integer)
+                                mError = SRAD_ERROR.FRAME_DESYNCHRO
 
                             End If
 
@@ -2175,7 +2175,7 @@ Namespace Px
                     Else
 
                         ' Timeout
-                        mError = CType(SRAD_ERROR.COMMAND_TIMED_OUT, Integer)
+                        mError = SRAD_ERROR.COMMAND_TIMED_OUT
                         ' Any Nothing from PxResponse.TryCreate is reported as COMMAND_TIMED_OUT.
                         Debug.WriteLine(String.Format(
                             "... Command {0} Timed Out",
@@ -2187,7 +2187,7 @@ Namespace Px
 
                     ' FAILED_TX is stored when TxCommand returns False; no reply is awaited in
                     ' that case.
-                    mError = CType(SRAD_ERROR.FAILED_TX, Integer)
+                    mError = SRAD_ERROR.FAILED_TX
                     Debug.WriteLine(String.Format(
                         "... Command {0} Failed Tx",
                         PxSupport.CommandIdToString(CType(Cmd.CmdId, Byte))
@@ -2198,7 +2198,7 @@ Namespace Px
                 ' Any exception raised while sending or parsing is swallowed here. The method
                 ' returns False with FAILED_TX, so LastStatusCode does not describe an earlier
                 ' command.
-                mError = CType(SRAD_ERROR.FAILED_TX, Integer)
+                mError = SRAD_ERROR.FAILED_TX
                 Debug.WriteLine("Px: Exception in TxCmdRxRsp: " & ex.Message)
             End Try
 

@@ -43,7 +43,7 @@ Namespace Px
 #Region "Thread Object Class"
         'defines a task/job to be given to the reader control thread
         Public Class ThreadTask
-            Public InputstoMonitor As Byte
+            Public InputsToMonitor As Byte
             Public OutputState As Boolean
             Public TimeOut As Integer = 0
             Public Task As ReaderTask
@@ -355,29 +355,29 @@ Namespace Px
         Public Shared Function DetectReader(ByVal ComPort As String, Optional ByVal BaudRate As Integer = 115200) As Boolean
             ' Uses its own PxComm at the given baud rate, separate from any running control. Any
             ' exception counts as no reader found.
-            Dim RFID As Boolean = False
+            Dim Found As Boolean = False
 
             Dim P101 As New PxComm
             Try
                 P101.Connect(ComPort, BaudRate)
                 If P101.IsConnected Then
                     If P101.UpdateReaderInfo = True Then
-                        RFID = True
+                        Found = True
 
                     Else
-                        RFID = False
+                        Found = False
                     End If
                 Else
-                    RFID = False
+                    Found = False
                 End If
 
                 P101.Disconnect()
                 P101 = Nothing
             Catch ex As Exception
-                RFID = False
+                Found = False
             End Try
 
-            Return RFID
+            Return Found
         End Function
 #End Region
 
@@ -518,7 +518,7 @@ Namespace Px
             If mComPort Is Nothing Then mP101.ConnectEthernet(mIPAddress, mIPPort) Else mP101.Connect(mComPort, PxComm.DEFAULT_BAUD_RATE)
             Result = mP101.UpdateReaderInfo
             If Result = True Then
-                RaiseEvent ReaderInformationChange(Me, mP101.ReaderIdentification & " : " & mP101.FirmWareVersion)
+                RaiseEvent ReaderInformationChange(Me, mP101.ReaderIdentification & " : " & mP101.FirmwareVersion)
                 Result = mP101.TurnRFOn
             End If
 
@@ -630,7 +630,7 @@ Namespace Px
                 RaiseEvent StatusChange(Me, ReaderTask.Errored)
                 mIsConnected = False
             Else
-                RaiseEvent ReaderInformationChange(Me, mP101.ReaderIdentification & " : " & mP101.FirmWareVersion)
+                RaiseEvent ReaderInformationChange(Me, mP101.ReaderIdentification & " : " & mP101.FirmwareVersion)
             End If
         End Sub
 

@@ -235,8 +235,8 @@ Public Class S002Comm
         Dim Command As New S002Command(CommandId.SetTagType)
         Dim Response As S002Response = Nothing
 
-        ' TT is cleared before sending, so after a failed call it reads NoTag.
-        TT = TagType.NoTag
+        ' mDetectedTagType is cleared before sending, so after a failed call it reads NoTag.
+        mDetectedTagType = TagType.NoTag
 
         Dim Data As New ByteWriter(False)
         Data.Write(CType(RFTagType, Byte))
@@ -248,11 +248,11 @@ Public Class S002Comm
 
                 If ((Not Response.Data Is Nothing) AndAlso (Response.Data.Count = 1)) Then
 
-                    ' An empty data item still counts as success, with TT left at NoTag.
+                    ' An empty data item still counts as success, with mDetectedTagType left at NoTag.
                     If (Response.Data(0).Length = 0) Then
                         Success = True
                     ElseIf Response.Data(0).Length > 0 Then
-                        TT = CType(Response.Data(0)(0), TagType)
+                        mDetectedTagType = CType(Response.Data(0)(0), TagType)
                         Success = True
                     End If
 
@@ -270,14 +270,14 @@ Public Class S002Comm
     End Function
 
     ''' <summary>
-    ''' TT is written by SetTagType and read by CheckTagPresent.
+    ''' mDetectedTagType is written by SetTagType and read by CheckTagPresent.
     ''' </summary>
-    Private TT As TagType
+    Private mDetectedTagType As TagType
 
     Public Function CheckTagPresent() As TagType
         ' CAuto asks the reader to detect the tag type. A failed call reports NoTag.
         If SetTagType(TagType.CAuto) Then
-            Return TT
+            Return mDetectedTagType
         Else
             Return TagType.NoTag
         End If
@@ -300,7 +300,6 @@ Public Class S002Comm
             ' Nothing.
             If Not ((Response.Data Is Nothing) OrElse (Response.Data.Count <> 1) OrElse (Response.Data(0).Length <> 4)) Then
 
-                IOStatus = New S00xIO
                 IOStatus = S00xIO.TryParse(Response.Data(0))
                 Success = True
 
@@ -322,7 +321,7 @@ Public Class S002Comm
     End Function
 
 
-    Public Function SetIO(ByVal IOsetting As S00xIO) As Boolean
+    Public Function SetIO(ByVal IOSetting As S00xIO) As Boolean
 
         Dim Success As Boolean = False
 
@@ -335,7 +334,7 @@ Public Class S002Comm
         Dim Response As S002Response = Nothing
 
         ' A Nothing setting returns False without sending anything.
-        If (IOsetting Is Nothing) Then
+        If (IOSetting Is Nothing) Then
             Return False
         End If
 
@@ -344,7 +343,7 @@ Public Class S002Comm
         Dim Data As New ByteWriter(False)
 
         ' The first byte is &H02 when signal detection is on, or &H00 when it is off.
-        If (IOsetting.SignalDetectionPin) Then
+        If (IOSetting.SignalDetectionPin) Then
             Data.Write(CByte(&H2)) '0000 0010
         Else
             Data.Write(CByte(&H0)) '0000 0000
@@ -358,35 +357,35 @@ Public Class S002Comm
         'bit 3 -bit 0  - outputs 
         'bit 7 -bit 4  - inputs 
 
-        If (IOsetting.VIO1) Then
+        If (IOSetting.VIO1) Then
             Result += &H1
         End If
 
-        If (IOsetting.VIO2) Then
+        If (IOSetting.VIO2) Then
             Result += &H2
         End If
 
-        If (IOsetting.VIO3) Then
+        If (IOSetting.VIO3) Then
             Result += &H4
         End If
 
-        If (IOsetting.VIO4) Then
+        If (IOSetting.VIO4) Then
             Result += &H8
         End If
 
-        If (IOsetting.DIO1) Then
+        If (IOSetting.DIO1) Then
             Result += &H10
         End If
 
-        If (IOsetting.DIO2) Then
+        If (IOSetting.DIO2) Then
             Result += &H20
         End If
 
-        If (IOsetting.DIO3) Then
+        If (IOSetting.DIO3) Then
             Result += &H40
         End If
 
-        If (IOsetting.DIO4) Then
+        If (IOSetting.DIO4) Then
             Result += &H80
         End If
 
@@ -403,13 +402,13 @@ Public Class S002Comm
 
 
 #Region "Standalone Mode"
-    Public Function SetStandaloneMode(ByVal Paramater As StandaloneModeParameter, ByVal Setting() As Byte) As Boolean
+    Public Function SetStandaloneMode(ByVal Parameter As StandaloneModeParameter, ByVal Setting() As Byte) As Boolean
         Dim Command As New S002Command(CommandId.StandaloneMode)
         Dim Response As S002Response = Nothing
 
         Dim Data As New ByteWriter
         ' The parameter byte comes first, followed by the raw setting bytes.
-        Data.Write(CByte(Paramater))
+        Data.Write(CByte(Parameter))
         Data.Write(Setting)
 
         Command.SetData(Data.Data)
@@ -418,14 +417,14 @@ Public Class S002Comm
 
     End Function
 
-    Public Function GetStandaloneModeSetting(ByVal Paramater As StandaloneModeParameter, ByRef Setting() As Byte) As Boolean
+    Public Function GetStandaloneModeSetting(ByVal Parameter As StandaloneModeParameter, ByRef Setting() As Byte) As Boolean
         Dim Success As Boolean = False
 
         Dim Command As New S002Command(CommandId.StandaloneMode)
         Dim Response As S002Response = Nothing
 
         Dim Data As New ByteWriter
-        Data.Write(CByte(Paramater))
+        Data.Write(CByte(Parameter))
 
         Command.SetData(Data.Data)
 
@@ -973,7 +972,7 @@ Public Class S002Comm
 
         Data = New ByteWriter(True)
         Data.Write(UID)
-        Data.Write(CType(FirstBlockNumber, Byte))
+        Data.Write(FirstBlockNumber)
         Data.Write(CType(NumberOfBlocks - 1, Byte))
         ISOCmd.SetData(Data.Data)
 
@@ -1045,7 +1044,7 @@ Public Class S002Comm
 
         Data = New ByteWriter(True)
         Data.Write(UID)
-        Data.Write(CType(BlockNumber, Byte))
+        Data.Write(BlockNumber)
         ISOCmd.SetData(Data.Data)
 
         ' Lock and write commands are sent as alike writing requests, which use the timings from
@@ -1305,7 +1304,7 @@ Public Class S002Comm
 
     End Function
 
-    Private Function ISOWriteMultipleBlocks(ByVal UID As ULong, ByVal FirstBlockNumber As Byte, ByVal NumberofBlocks As Byte, ByVal BlockData() As Byte, ByVal WriteOptionFlag As Boolean, ByVal BlockSize As Byte) As Boolean
+    Private Function ISOWriteMultipleBlocks(ByVal UID As ULong, ByVal FirstBlockNumber As Byte, ByVal NumberOfBlocks As Byte, ByVal BlockData() As Byte, ByVal WriteOptionFlag As Boolean, ByVal BlockSize As Byte) As Boolean
         'Not Supported By S002 in Version 1.0.
         Dim Success As Boolean
 
@@ -1327,7 +1326,7 @@ Public Class S002Comm
         Data = New ByteWriter(True)
         Data.Write(UID)
         Data.Write(FirstBlockNumber)
-        Data.Write(CType(NumberofBlocks - 1, Byte))
+        Data.Write(CType(NumberOfBlocks - 1, Byte))
         Data.Write(BlockData)
         ISOCmd.SetData(Data.Data)
 
@@ -2006,7 +2005,7 @@ Public Class S002Comm
 
     End Function
 
-    Public Function C270WriteBlock(ByVal Block As Byte, ByVal TimeSlotstoWrite As UShort, ByVal BlockData As UInt32, ByRef TimeSlotsWritten As UShort) As Boolean
+    Public Function C270WriteBlock(ByVal Block As Byte, ByVal TimeSlotsToWrite As UShort, ByVal BlockData As UInt32, ByRef TimeSlotsWritten As UShort) As Boolean
 
         Dim Success As Boolean
         Dim Command As New S002Command(CommandId.C270WriteBlock)
@@ -2030,7 +2029,7 @@ Public Class S002Comm
         Data = New ByteWriter(False)
         Data.Write(Block)
         Data.Write(BlockData)
-        Data.Write(TimeSlotstoWrite)
+        Data.Write(TimeSlotsToWrite)
         Command.SetData(Data.Data)
 
         If TxCmdRxRsp(Command, SRADResponse) Then
@@ -2047,7 +2046,7 @@ Public Class S002Comm
                 ' The write only counts as a success if every requested slot reports as written. A
                 ' partial write returns False, and TimeSlotsWritten shows which slots took the
                 ' data.
-                Success = (TimeSlotsWritten = TimeSlotstoWrite)
+                Success = (TimeSlotsWritten = TimeSlotsToWrite)
 
             End If
         End If
@@ -2369,7 +2368,7 @@ Public Class S002Comm
 #End Region
 
 #Region "Reader Information"
-    Public ReadOnly Property FirmWareVersion() As String
+    Public ReadOnly Property FirmwareVersion() As String
         Get
             If (Not IsConnected) Then
                 ' A reader that is not identified reports "0.0.0" instead of stale information.

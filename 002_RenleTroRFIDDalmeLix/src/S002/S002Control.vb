@@ -233,7 +233,7 @@ Namespace S002
       End Get
     End Property
 
-    Public Property COMPort() As String
+    Public Property ComPort() As String
       Get
         Return mComPort
       End Get
@@ -288,7 +288,7 @@ Namespace S002
       mS002.Connect(mComPort, S002Comm.DEFAULT_BAUD_RATE)
       Ok = mS002.UpdateReaderInfo()
       If Ok Then
-        RaiseEvent ReaderInformationChange(Me, mS002.FirmWareVersion)
+        RaiseEvent ReaderInformationChange(Me, mS002.FirmwareVersion)
         Ok = mS002.TurnRFOn(False)
       End If
 
@@ -357,7 +357,7 @@ Namespace S002
 
     ''' <summary>
     ''' Publishes ReaderIdentification through the same event that initialization uses for
-    ''' FirmWareVersion.
+    ''' FirmwareVersion.
     ''' </summary>
     Private Sub UpdateReaderInformationThreadEntry()
       If Not (mS002.UpdateReaderInfo()) Then
@@ -378,12 +378,12 @@ Namespace S002
     ''' </summary>
     Public Shared Function DetectReader(ByVal ComPort As String, Optional ByVal BaudRate As Integer = S002Comm.DEFAULT_BAUD_RATE) As Boolean
       Dim Result As Boolean = False
-      Dim S002 As New S002Comm
+      Dim Probe As New S002Comm
 
       Try
-        S002.Connect(ComPort, BaudRate)
-        If S002.IsConnected Then
-          If S002.UpdateReaderInfo Then
+        Probe.Connect(ComPort, BaudRate)
+        If Probe.IsConnected Then
+          If Probe.UpdateReaderInfo Then
             ' Get the Reader Info
             Result = True
           Else
@@ -396,12 +396,12 @@ Namespace S002
         End If
 
         ' Clean up
-        S002.Disconnect()
-        S002 = Nothing
+        Probe.Disconnect()
+        Probe = Nothing
 
       Catch ex As Exception
         Result = False
-        S002.Disconnect()
+        Probe.Disconnect()
       End Try
 
       Return Result
@@ -410,9 +410,9 @@ Namespace S002
     ''' <summary>
     ''' Attempt to take a Series D2 reader out of stand-alone mode
     ''' </summary>
-    Public Shared Function TakeOutofStandaloneMode(ByVal ComPort As String, Optional ByVal BaudRate As Integer = S002Comm.DEFAULT_BAUD_RATE) As Boolean
+    Public Shared Function TakeOutOfStandaloneMode(ByVal ComPort As String, Optional ByVal BaudRate As Integer = S002Comm.DEFAULT_BAUD_RATE) As Boolean
       Dim Result As Boolean = False
-      Dim S002 As S002Comm
+      Dim Probe As S002Comm
       Dim SerCon As SerialConnection
       Dim TmpBaud As Integer
       ' The reader's current baud rate is unknown, so "S" is sent once at each rate in this
@@ -445,11 +445,11 @@ Namespace S002
 
         ' Now, just go thorugh the normal logic to detect the reader
         Try
-          S002 = New S002Comm
+          Probe = New S002Comm
 
-          S002.Connect(ComPort, BaudRate)
-          If S002.IsConnected Then
-            If S002.UpdateReaderInfo Then
+          Probe.Connect(ComPort, BaudRate)
+          If Probe.IsConnected Then
+            If Probe.UpdateReaderInfo Then
               ' Get the Reader Info
               Result = True
             Else
@@ -462,12 +462,12 @@ Namespace S002
           End If
 
           ' Clean up
-          S002.Disconnect()
-          S002 = Nothing
+          Probe.Disconnect()
+          Probe = Nothing
 
         Catch ex As Exception
           Result = False
-          S002.Disconnect()
+          Probe.Disconnect()
         End Try
 
       End If

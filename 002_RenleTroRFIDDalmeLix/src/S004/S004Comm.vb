@@ -180,7 +180,7 @@ Public Class S004Comm
         'Detect the chip type
         '
         Dim ReturnValue As Boolean = False
-        Dim ProgramCmd As New S004Command(S004Support.DetectChipCmd)
+        Dim DetectCmd As New S004Command(S004Support.DetectChipCmd)
         Dim rsp As S004Response = Nothing
         Dim encodedData As Utility.ByteWriter
 
@@ -189,9 +189,9 @@ Public Class S004Comm
         encodedData = New Utility.ByteWriter(False)
 
         encodedData.Write(CType(Mode, Byte))
-        ProgramCmd.SetData(encodedData.Data)
+        DetectCmd.SetData(encodedData.Data)
 
-        If TxCmdRxRsp(ProgramCmd, rsp) Then
+        If TxCmdRxRsp(DetectCmd, rsp) Then
 
             If Not rsp.IsError Then
 
@@ -437,7 +437,7 @@ Public Class S004Comm
     ''' </summary>
     Private Function ISOGetMultipleBlockSecurityStatus(ByVal UID As ULong, _
                                                        ByVal FirstBlockNumber As Byte, _
-                                                       ByVal NumberofBlocks As Byte, _
+                                                       ByVal NumberOfBlocks As Byte, _
                                                        ByRef BlockStatus As Byte(), _
                                                        ByVal WithUID As Boolean) As Boolean
         'Is Locked Cmd
@@ -450,12 +450,12 @@ Public Class S004Comm
                                                      ISO15693.CommandId.GetMultipleBlockSecurityStatus)
         Dim rsp As ISO15693.ISO15693Response = Nothing
 
-        If NumberofBlocks = 0 Then
+        If NumberOfBlocks = 0 Then
             Throw New ArgumentException("Invalid Number of Blocks", "NumberOfBlocks")
         End If
         ' Example: first block 250 with 5 blocks gives 255 and passes, but with 6 blocks gives 256
         ' and is rejected.
-        If CInt(FirstBlockNumber) + NumberofBlocks > 255 Then
+        If CInt(FirstBlockNumber) + NumberOfBlocks > 255 Then
             Throw New ArgumentException("Invalid Combination of First Block and Number of Blocks", "FirstBlock, NumberOfBlocks")
         End If
 
@@ -468,9 +468,9 @@ Public Class S004Comm
             SendBuffer.Write(UID)
             ISOCmd.Flags = ISOCmd.Flags Or ISO15693.RequestFlags.UID
         End If
-        SendBuffer.Write(CType(FirstBlockNumber, Byte))
+        SendBuffer.Write(FirstBlockNumber)
         ' The count is sent as NumberOfBlocks - 1, which is why 0 blocks is rejected above.
-        SendBuffer.Write(CType(NumberofBlocks - 1, Byte))
+        SendBuffer.Write(CType(NumberOfBlocks - 1, Byte))
         ISOCmd.SetData(SendBuffer.Data)
 
 
@@ -478,9 +478,9 @@ Public Class S004Comm
             If Not rsp.IsError Then
                 ' One status byte per block is expected after six leading bytes. Any other length
                 ' returns False with BlockStatus left Nothing.
-                If rsp.Data.Length = NumberofBlocks + 6 Then
-                    ReDim BlockStatus(NumberofBlocks - 1)
-                    System.Array.Copy(rsp.Data, 6, BlockStatus, 0, NumberofBlocks)
+                If rsp.Data.Length = NumberOfBlocks + 6 Then
+                    ReDim BlockStatus(NumberOfBlocks - 1)
+                    System.Array.Copy(rsp.Data, 6, BlockStatus, 0, NumberOfBlocks)
                     Return True
                 End If
             Else
@@ -783,7 +783,7 @@ Public Class S004Comm
     ''' </summary>
     ''' <param name="UID"></param>
     ''' <param name="FirstBlockNumber"></param>
-    ''' <param name="NumberofBlocks"></param>
+    ''' <param name="NumberOfBlocks"></param>
     ''' <param name="BlockData"></param>
     ''' <param name="WriteOptionFlag"></param>
     ''' <param name="BlockSize"></param>
@@ -791,7 +791,7 @@ Public Class S004Comm
     ''' <remarks>Write Multiple Blocks should be replaced by Block Iteration and Tag Buffer Calls</remarks>
     Private Function ISOWriteMultipleBlocks(ByVal UID As ULong, _
                                             ByVal FirstBlockNumber As Byte, _
-                                            ByVal NumberofBlocks As Byte, _
+                                            ByVal NumberOfBlocks As Byte, _
                                             ByVal BlockData As Byte(), _
                                             ByVal WriteOptionFlag As Boolean, _
                                             ByVal BlockSize As Byte) As Boolean
@@ -816,7 +816,7 @@ Public Class S004Comm
         SendBuffer = New Utility.ByteWriter(True)
         SendBuffer.Write(UID)
         SendBuffer.Write(FirstBlockNumber)
-        SendBuffer.Write(CType(NumberofBlocks - 1, Byte))
+        SendBuffer.Write(CType(NumberOfBlocks - 1, Byte))
         SendBuffer.Write(BlockData)
         ISOCmd.SetData(SendBuffer.Data)
 
@@ -1247,7 +1247,7 @@ Public Class S004Comm
     ''' This is Nothing until a reader info request has succeeded. Unlike ReaderIdentification, it
     ''' is returned even when not connected.
     ''' </summary>
-    Public ReadOnly Property FirmWareVersion() As String
+    Public ReadOnly Property FirmwareVersion() As String
         Get
             Return mReaderInfo.FWVersion
         End Get
