@@ -91,7 +91,7 @@ Public Class S002Controller
 
     Protected Overrides Sub ThreadMain()
         Dim ManualState As Integer = 0
-        Dim RunFlag As Boolean
+        Dim ShutDownRequested As Boolean
         Dim StopFlag As Boolean
         ' WaitAny reports the lowest signalled index, so shutdown outranks queued commands, and
         ' both outrank auto scan. mAutoScanEvent is manual-reset, so while scanning it stays set
@@ -99,7 +99,7 @@ Public Class S002Controller
         Dim WaitHandles() As System.Threading.WaitHandle = New System.Threading.WaitHandle(2) {ShutdownEvent, mCommandQueue.WaitDequeue, mAutoScanEvent}
         Dim WaitResult As Integer
 
-        RunFlag = False
+        ShutDownRequested = False
 
         Do
             Try
@@ -123,9 +123,9 @@ Public Class S002Controller
                 If ShutdownEvent.WaitOne(100, False) Then
                     'stop the scanner
                     If mAutoScanning Then mAutoScanEvent.Reset()
-                    ' Setting RunFlag ends the loop after this pass. The reader is disconnected
+                    ' Setting ShutDownRequested ends the loop after this pass. The reader is disconnected
                     ' once, below.
-                    RunFlag = True
+                    ShutDownRequested = True
                 Else
                     WaitResult = System.Threading.WaitHandle.WaitAny(WaitHandles, mWakeupInterval, False)
                     ' Reader info is refreshed only when nothing
@@ -147,7 +147,7 @@ Public Class S002Controller
                 ' as it was.
                 RaiseEvent StatusChange(Me, ReaderTask.Errored)
             End Try
-        Loop Until RunFlag = True
+        Loop Until ShutDownRequested = True
 
         'Do Shutdown tasks
         mIsConnected = False
