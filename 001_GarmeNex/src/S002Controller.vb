@@ -123,14 +123,13 @@ Public Class S002Controller
                 If ShutdownEvent.WaitOne(100, False) Then
                     'stop the scanner
                     If mAutoScanning Then mAutoScanEvent.Reset()
-                    ' Setting ShutDownRequested ends the loop after this pass. The reader is disconnected
-                    ' once, below.
+                    ' Setting ShutDownRequested ends the loop after this pass. The reader is
+                    ' disconnected once, below.
                     ShutDownRequested = True
                 Else
                     WaitResult = System.Threading.WaitHandle.WaitAny(WaitHandles, mWakeupInterval, False)
-                    ' Reader info is refreshed only when nothing
-                    ' was signalled for mWakeupInterval ms, so an active scan or a steady flow of
-                    ' commands never triggers the refresh.
+                    ' Reader info is refreshed only when nothing was signalled for mWakeupInterval
+                    ' ms, so an active scan or a steady flow of commands never triggers the refresh.
                     If WaitResult = System.Threading.WaitHandle.WaitTimeout Then
                         'refresh the reader information; the reader is marked as disconnected
                         'if the status retrieval was not successful.

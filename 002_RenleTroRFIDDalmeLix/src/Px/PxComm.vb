@@ -1345,8 +1345,8 @@ Namespace Px
             ' exceed 255.
             LastBlock = StartBlock + BlocksToRead - 1
             ' Example: StartBlock 10 with 40 blocks of 4 bytes gives requests for blocks 10-27,
-            ' 28-45 and 46-49 (18, 18 and 4 blocks). With
-            ' BlocksToRead 0 the loop never runs, and an empty array is returned with True.
+            ' 28-45 and 46-49 (18, 18 and 4 blocks). With BlocksToRead 0 the loop never runs, and
+            ' an empty array is returned with True.
             For DestBlockIndex = StartBlock To LastBlock Step MaxBlockRead
                 BlocksToReadNow = MaxBlockRead
                 If DestBlockIndex + MaxBlockRead - 1 > LastBlock Then

@@ -248,7 +248,8 @@ Public Class S002Comm
 
                 If ((Not Response.Data Is Nothing) AndAlso (Response.Data.Count = 1)) Then
 
-                    ' An empty data item still counts as success, with mDetectedTagType left at NoTag.
+                    ' An empty data item still counts as success, with mDetectedTagType left at
+                    ' NoTag.
                     If (Response.Data(0).Length = 0) Then
                         Success = True
                     ElseIf Response.Data(0).Length > 0 Then
